@@ -1,0 +1,101 @@
+#Region "Imports"
+
+Imports System.Data.OleDb
+Imports System.IO.Ports
+Imports System.Text.RegularExpressions
+
+#End Region
+
+Partial Public Class F_Start
+    Inherits System.Windows.Forms.Form
+
+    Private Sub WritePolter_bis_20210428(strPolter As String, ID_Log As String)
+
+        Dim strSQL As String
+        Dim sqlData As DataSet
+        Dim strWert As String
+        Dim strZeile1 As String = ""
+        Dim strZeile2 As String = ""
+        Dim strGMS1 As String = ""
+        Dim strGMS2 As String = ""
+        Dim strZeile3 As String = ""
+        Dim strZeile4 As String = ""
+        Dim strZeile5 As String = ""
+        Dim strZeile6 As String = ""
+        Dim strZeile7 As String = ""
+        Dim strFeldOhneNR As String = ""
+        Dim strVerschiebung As String = ""
+        Dim Verschiebung As String = ""
+        Dim LieferantenName As String = ""
+        Dim strFeld() As String
+        ReDim strFeld(0)
+
+        strSQL = "SELECT ISNULL(SUM(HAB.KUBATUR),0) KUB, ISNULL(SUM(HAB.STK),0) STK, HAB_KOPF.NAME as LISTE, 
+            CASE WHEN max(ISNULL(HAB_LOS_KOPF.LOSNR,'')) = min(ISNULL(HAB_LOS_KOPF.LOSNR,'')) then max(ISNULL(HAB_LOS_KOPF.LOSNR,'')) else  min(ISNULL(HAB_LOS_KOPF.LOSNR,'')) + '-' + max(ISNULL(HAB_LOS_KOPF.LOSNR,'')) end  AS LOS, 
+            T_ABFUHRSTATUS.LANG ABFUHR_LANG, POLTER.LAGERPLATZ, POLTER.BEMERKUNG, GEO_POSITION.GEO.STX as COORDINATE1, GEO_POSITION.GEO.STY as COORDINATE2,  CASE WHEN MAX(cast(HAB.LAENGE as nvarchar(15))) =  MIN(cast(HAB.LAENGE as nvarchar(15))) THEN MAX(cast(HAB.LAENGE as nvarchar(15))) ELSE MIN(cast(HAB.LAENGE as nvarchar(15))) + ' bis ' + MAX(cast(HAB.LAENGE as nvarchar(15))) end as LAENGE, POLTER.NL_POLTER_ID " & vbCr
+        strSQL += "FROM HAB "
+        strSQL += "INNER JOIN HAB_KOPF On HAB_KOPF.ID = HAB.ID_HAB_KOPF "
+        strSQL += "LEFT JOIN HAB_LOS_KOPF On HAB_LOS_KOPF.ID = HAB.ID_LOS_KOPF "
+        strSQL += "LEFT JOIN POLTER On POLTER.ID = HAB.ID_POLTER "
+        strSQL += "LEFT JOIN T_ABFUHRSTATUS on POLTER.ID_T_ABFUHRSTATUS = T_ABFUHRSTATUS.ID "
+        strSQL += "LEFT JOIN GEO_POSITION On GEO_POSITION.ID = POLTER.ID_GEO_POSITION "
+        strSQL += strJoin
+        strSQL += " WHERE POLTER.ID IN "
+        strSQL += "(SELECT HAB.ID_POLTER FROM HAB LEFT JOIN HAB_LOS_KOPF On HAB_LOS_KOPF.ID = HAB.ID_LOS_KOPF LEFT JOIN POLTER On POLTER.ID = HAB.ID_POLTER "
+        strSQL += strJoin & " WHERE HAB.ID = " & ID_Log & " And " & strWhere & ") AND " & strWhere
+        strSQL += " GROUP BY HAB_KOPF.NAME, T_ABFUHRSTATUS.LANG , POLTER.LAGERPLATZ, POLTER.BEMERKUNG, GEO_POSITION.GEO.STX, GEO_POSITION.GEO.STY, POLTER.NL_POLTER_ID "
+
+        sqlData = sql.Execute(strSQL)
+
+        Dim KUBATUR As Double
+        Dim Anzahl As Long
+
+        If sqlData.Tables(0).Rows.Count > 0 Then
+
+            KUBATUR = sqlData.Tables(0).Rows(0).Item("KUB")
+            Anzahl = sqlData.Tables(0).Rows(0).Item("stk")
+
+            LieferantenName = sqlData.Tables(0).Rows(0).Item("liste") & ""
+            strVerschiebung = sqlData.Tables(0).Rows(0).Item("LOS") & ""
+
+            Verschiebung = sqlData.Tables(0).Rows(0).Item("LAENGE") & ""
+            strFeldOhneNR = sqlData.Tables(0).Rows(0).Item("NL_POLTER_ID") & ""
+
+            strZeile1 = IIf(sqlData.Tables(0).Rows(0).Item("COORDINATE2") & "" <> "", "Nord: " & Strings.Left(sqlData.Tables(0).Rows(0).Item("COORDINATE2") & "", 9) & " ", "")
+            strGMS1 = GetGMS(sqlData.Tables(0).Rows(0).Item("COORDINATE2") & "")
+            If strGMS1 <> "" Then strZeile1 = strZeile1 & "(" & strGMS1 & ") "
+            strZeile2 = IIf(sqlData.Tables(0).Rows(0).Item("COORDINATE1") & "" <> "", "Ost: " & Strings.Left(sqlData.Tables(0).Rows(0).Item("COORDINATE1") & "", 9) & " ", "")
+            strGMS2 = GetGMS(sqlData.Tables(0).Rows(0).Item("COORDINATE1") & "")
+            If strGMS2 <> "" Then strZeile2 = strZeile2 & "(" & strGMS2 & ") "
+            strZeile3 = IIf(sqlData.Tables(0).Rows(0).Item("ABFUHR_LANG") & "" <> "", "Abfuhr: " & sqlData.Tables(0).Rows(0).Item("ABFUHR_LANG") & " ", "")
+            strZeile4 = IIf(sqlData.Tables(0).Rows(0).Item("LAGERPLATZ") & "" <> "", "Lagerplatz: " & sqlData.Tables(0).Rows(0).Item("LAGERPLATZ") & " ", "")
+            strZeile5 = IIf(sqlData.Tables(0).Rows(0).Item("BEMERKUNG") & "" <> "", "Bemerkung: " & sqlData.Tables(0).Rows(0).Item("BEMERKUNG") & "", "")
+            strZeile6 = ""
+            strZeile7 = ""
+        End If
+
+        If strFeldOhneNR <> "" Then
+            strFeldOhneNR = ", " & LoadString(2259) & ": " & strFeldOhneNR
+        End If
+
+
+        objExcel.Range("A" & Trim(Str(Zeile))).Value = "PoltNr.:  " & strPolter & strFeldOhneNR & " ( " & Anzahl & " Stk " & KUBATUR & " Fm ) " & strZeile1 & strZeile2
+        objExcel.Range("A" & Trim(Str(Zeile))).Font.Bold = True
+        Zeile = Zeile + 1
+        strWert = strZeile3 & strZeile4 & strZeile5 & strZeile6 & strZeile7
+        If strWert <> "" Then
+            objExcel.Range("A" & Trim(Str(Zeile))).Value = strWert
+            objExcel.Range("A" & Trim(Str(Zeile))).Font.Bold = True
+            Zeile = Zeile + 1
+        End If
+
+        If strFirma = "ALF" Then
+            strWert = "http://geoportal.bayern.de/bayernatlas/?X=" & strZeile1 & "&Y=" & strZeile2 & "&zoom=10&lang=de&topic=ba&bgLayer=atkis&catalogNodes=122&crosshair=marker"
+            objExcel.Range("A" & Trim(Str(Zeile))).Select()
+            objExcel.ActiveSheet.Hyperlinks.Add(Anchor:=objExcel.Selection, Address:=strWert, TextToDisplay:="Link zu Bayeratlas ...")
+            Zeile = Zeile + 1
+        End If
+
+    End Sub
+
+End Class

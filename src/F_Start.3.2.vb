@@ -1,0 +1,95 @@
+Imports Microsoft.VisualBasic.Interaction
+Imports Microsoft.Office.Interop
+Imports System.IO
+Imports System.Windows.Forms
+
+Partial Public Class F_Start
+    Inherits System.Windows.Forms.Form
+
+    Private Sub InitGlobalVariables()
+        Dim strTemp As String
+        Dim intZaehler As Integer
+        Dim intMaxZeilen As Integer
+        Dim blnOK As Boolean
+        Dim objExcelErr As Exception
+        Dim objExcelErr1 As Exception
+
+        strTemp = ""
+        intMaxZeilen = 200
+
+        blnOK = False
+        Try
+            objExcel = CType(GetObject("", "Excel.Application"), Excel.Application)
+            blnOK = True
+        Catch objExcelErr
+            Try
+                ' If no running instance can be obtained, a new one is started.
+                objExcel = CType(CreateObject("Excel.Application"), Excel.Application)
+                blnOK = True
+            Catch objExcelErr1
+
+                MsgBox("Excel konnte nicht gestartet werden.")
+            End Try
+        End Try
+
+        Select Case UCase(param.BELEGART)
+            Case "", "HAB"
+                strTemp = "Holzliste*"
+
+            Case "RECHNUNG", "ANGEBOT", "BEREITSTELLUNG", "BEREITSTELLUNG_HINTERGRUND", "POLTER"
+                strTemp = "Lieferschein*"
+
+
+        End Select
+
+        If blnOK = True Then
+
+            flbVorlagen.InitialDirectory = GetTemplatesPath()
+            flbVorlagen.FileName = strTemp
+            flbVorlagen.Filter = "Excel Vorlagen mit Makro (*.xlt;*.xltm)|*.XLT;*.XLTM"
+            flbVorlagen.RestoreDirectory = True
+
+            ' More than one matching template lets the user choose; a single match is taken
+            ' directly.
+            If Directory.GetFiles(flbVorlagen.InitialDirectory, flbVorlagen.FileName).Count > 1 Then
+                If flbVorlagen.ShowDialog() = DialogResult.OK Then
+                    strVorlage = flbVorlagen.FileName
+                End If
+            Else
+                Try
+                    ' First throws when no template matches, so the form shows an error and
+                    ' closes.
+                    strVorlage = Directory.GetFiles(flbVorlagen.InitialDirectory, flbVorlagen.FileName).First
+                Catch ex As Exception
+                    MessageBox.Show(LoadString(2009) & " " & LoadString(1110), "WinforstProNG", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    Me.Close()
+                    Return
+                End Try
+            End If
+
+            If UCase(param.BELEGART) = "BEREITSTELLUNG_HINTERGRUND" Or UCase(param.BELEGART) = "POLTER" Then
+                ' Blatt nicht anzeigen, da nur als temporäre Datei
+                objExcel.Application.Visible = False
+            Else
+                objExcel.Application.Visible = True
+            End If
+
+            Workbook = objExcel.Workbooks.Open(strVorlage)
+            lAdressformat = "1"
+            ReDim FEinzeln(0)
+            Workbook.Worksheets(2).Activate()
+            For intZaehler = 1 To intMaxZeilen
+                ' objExcel.Cells refers to the active sheet, which is why sheet 2 is activated
+                ' first. Row 1 is skipped: intZaehler 1 reads row 2, and 200 reads row 201. The
+                ' key comes from column A, trimmed and upper-cased, and the value from column B.
+                SaveInGblVar(UCase(Trim(CStr(objExcel.Cells(intZaehler + 1, 1).Value))), Trim(CStr(objExcel.Cells(intZaehler + 1, 2).Value)))
+            Next intZaehler
+
+            ' Switch back so the first sheet is the active one after the settings are read.
+            Workbook.Worksheets(1).Activate()
+
+        End If
+
+    End Sub
+
+End Class
