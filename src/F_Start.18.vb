@@ -29,15 +29,15 @@ Partial Public Class F_Start
         SortMyListView(listView1, e.Column, False, True)
     End Sub
 
-    Private Sub dtVon_ValueChanged(sender As Object, e As EventArgs)
+    Private Sub dtVon_ValueChanged(sender As Object, e As EventArgs) Handles dtVon.ValueChanged
         LoadListview1()
     End Sub
 
-    Private Sub dtBis_ValueChanged(sender As Object, e As EventArgs)
+    Private Sub dtBis_ValueChanged(sender As Object, e As EventArgs) Handles dtBis.ValueChanged
         LoadListview1()
     End Sub
 
-    Private Sub btnParamInfo_Click(sender As Object, e As EventArgs)
+    Private Sub btnParamInfo_Click(sender As Object, e As EventArgs) Handles btnParamInfo.Click
         MsgBox("Parameter:" & Chr(13) & "DB: " & param.GetOriginalParam())
     End Sub
 
@@ -45,7 +45,7 @@ Partial Public Class F_Start
 
     End Sub
 
-    Private Sub cmbListenart_SelectedIndexChanged_1(sender As Object, e As EventArgs)
+    Private Sub cmbListenart_SelectedIndexChanged_1(sender As Object, e As EventArgs) Handles cmbListenart.SelectedIndexChanged
         LoadListview1()
     End Sub
 

@@ -260,6 +260,7 @@ Partial Public Class F_Start
 		If iCheck = 0 Then
 			Cursor.Current = Cursors.WaitCursor
 			sql.Instance()
+			wfpIniPath = param.ini_Path()
 			strLANGUAGE = GetLanguageUsers(param.ID_USER())
 			InitGlobalVariables()
 			' The format has three decimal places, the same number as AnzNachk below, so change
@@ -287,9 +288,10 @@ Partial Public Class F_Start
 			End Select
 			MessageBox.Show("Fehler: Parameter " & strFehler & " ist falsch. Bitte kontrollieren und ggf. korrigieren.", "WinforstPro NG", MessageBoxButtons.OK, MessageBoxIcon.Error)
 			Close()
+			' Close() does not leave this handler, so Load ends here after a failed parameter
+			' check.
+			Exit Sub
 		End If
-		' Close() does not leave this handler, so the steps below still run after a failed
-		' parameter check.
 		Select Case param.BELEGART()
 			' These document types have no date range and no mail sending. cbEmail is cleared
 			' here, after InitFormFields set it from lMailSenden, so the stored mail setting never

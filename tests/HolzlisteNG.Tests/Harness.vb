@@ -1,0 +1,47 @@
+Imports System.Reflection
+
+''' <summary>
+''' Opens F_Start as the program does, with a start line set through the one seam, answers its
+''' message boxes with OK and records their texts.
+''' </summary>
+Public Module Harness
+    Public Const Conn = "Data Source=127.0.0.1,14330;Initial Catalog=holzliste;User ID=sa;Password=demo"
+    Public ReadOnly IniPath As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/demo.ini"))
+    Public ReadOnly Messages As New List(Of String)
+    Private answerer As Timer
+
+    Public Function DemoLine(Optional access As String = "1", Optional belegart As String = "", Optional id As String = "") As String
+        Return "|" & Conn & "|" & IniPath & "|" & access & "|1|" & belegart & "|" & id & "|"
+    End Function
+
+    Public Function Open(line As String) As F_Start
+        If answerer Is Nothing Then
+            answerer = New Timer With {.Interval = 100}
+            AddHandler answerer.Tick, AddressOf AnswerMessageBoxes
+            answerer.Start()
+        End If
+        Messages.Clear()
+        Dim form As New F_Start
+        SetLine(FieldOf(form, "param"), line)
+        SetLine(FieldOf(FieldOf(form, "sql"), "param"), line)
+        form.Show()
+        Application.DoEvents()
+        Return form
+    End Function
+
+    Private Sub AnswerMessageBoxes(sender As Object, e As EventArgs)
+        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
+            Messages.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)))
+            box.Close()
+        Next
+    End Sub
+
+    Public Function Ctl(Of T As Control)(form As Form, name As String) As T
+        Return CType(form.Controls.Find(name, True)(0), T)
+    End Function
+
+    ''' <summary>The Excel stand-in the form prints into.</summary>
+    Public Function Excel(form As F_Start) As Object
+        Return FieldOf(form, "objExcel")
+    End Function
+End Module
