@@ -87,7 +87,7 @@ Partial Public Class F_Start
         Zeile += 1
         If DS.Tables(0).Rows.Count > 0 Then
 
-            For ii = 0 To 6
+            For ii = 0 To 7
                 ' A NULL total, for example a measure with no matching rows, yields "" and is
                 ' skipped. No row is used for it, so the rows written stay contiguous.
                 If DS.Tables(0).Rows(0)(ii) & "" <> "" Then
