@@ -40,6 +40,29 @@ Public Module Harness
         Return CType(form.Controls.Find(name, True)(0), T)
     End Function
 
+    ''' <summary>Runs SQL on the demo database; values are passed as @p0, @p1, ….</summary>
+    Public Function Query(sqlText As String, ParamArray values As Object()) As DataTable
+        Using connection As New SqlClient.SqlConnection(Conn), cmd As New SqlClient.SqlCommand(sqlText, connection)
+            For i = 0 To values.Length - 1
+                cmd.Parameters.AddWithValue("@p" & i, values(i))
+            Next
+            Dim table As New DataTable
+            connection.Open()
+            table.Load(cmd.ExecuteReader())
+            Return table
+        End Using
+    End Function
+
+    ''' <summary>Starts the program as its users do, with the line as its command line, and waits for it to end.</summary>
+    Public Function RunProgram(line As String) As String
+        Dim start As New ProcessStartInfo("mono", """" & AppDomain.CurrentDomain.BaseDirectory & "HolzlisteNG.exe"" " & line) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using program = Process.Start(start)
+            Dim output = program.StandardOutput.ReadToEnd()
+            Check(program.WaitForExit(120000), "the program ends by itself")
+            Return output
+        End Using
+    End Function
+
     ''' <summary>The Excel stand-in the form prints into.</summary>
     Public Function Excel(form As F_Start) As Object
         Return FieldOf(form, "objExcel")
