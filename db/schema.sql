@@ -1,3 +1,4 @@
+-- The tables and columns the program reads and writes (SQL Server, T-SQL), in their plainest form.
 CREATE TABLE ACL (ID int NOT NULL PRIMARY KEY, LANG nvarchar(100), ID_ACL_0 int, ID_ACL_1 int, ID_ACL_2 int, ID_ACL_3 int, ID_ACL_4 int)
 GO
 CREATE TABLE USERS (ID int NOT NULL PRIMARY KEY, LANGUAGE nvarchar(10))

@@ -22,7 +22,6 @@ Partial Public Class F_Start
             LosStr = ""
             AnzLose = 0
             lLosweise = 0
-            lGesamt = False
 
             If Listenart <> "" Then
                 strWhere = strWhere & " AND HAB.ID_T_HABART = " & Listenart

@@ -1,3 +1,5 @@
+-- Demo data for the SQL Server stand-in (T-SQL, run by stubs/SqlServer/start.sh after db/schema.sql): an ACL tree,
+-- user 1 (DE), captions, options, lookups, six timber lists with lots, piles and stems, and one document of each type.
 INSERT INTO ACL (ID, LANG, ID_ACL_0, ID_ACL_1, ID_ACL_2, ID_ACL_3, ID_ACL_4) VALUES
 (1, N'Forstbetrieb Demo', 1, NULL, NULL, NULL, NULL),
 (2, N'Revier Nord', 1, 2, NULL, NULL, NULL),
@@ -311,7 +313,12 @@ INSERT INTO HAB (ID, ID_HAB_KOPF, ID_LOS_KOPF, ID_POLTER, ID_T_HABART, ID_T_ERFA
 (30, 5, 11, 8, 1, 1, 1, 1, 3, 1, 2, 5, 1, NULL, 2, 6, NULL, N'3', NULL, 10.0, 45.0, 1, NULL, 1.59, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, 0, 2.0),
 (31, 5, 11, 8, 1, 2, NULL, 1, 4, 5, NULL, NULL, 2, NULL, 1, 6, NULL, N'4', NULL, 1.0, NULL, NULL, 15.0, 10.5, 15.0, NULL, NULL, NULL, 0.7, NULL, NULL, NULL, NULL, NULL),
 (32, 6, 12, 9, 1, 1, 1, 1, 1, 1, 2, 3, 1, NULL, 2, 7, NULL, N'1', NULL, 16.0, 30.0, 1, NULL, 1.131, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, 0, 2.0),
-(33, 6, 13, 9, 1, 1, 1, 1, 1, 1, 3, 2, 1, NULL, 2, 7, NULL, N'2', NULL, 14.0, 24.0, 1, NULL, 0.633, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, 0, 2.0)
+(33, 6, 13, 9, 1, 1, 1, 1, 1, 1, 3, 2, 1, NULL, 2, 7, NULL, N'2', NULL, 14.0, 24.0, 1, NULL, 0.633, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, 0, 2.0),
+(34, 1, 1, 2, 1, 1, 1, 1, 1, 1, 2, 3, 1, NULL, 2, 2, NULL, N'11', NULL, 14.0, 32.0, 1, NULL, 1.126, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, 0, 2.0),
+(35, 1, 2, 2, 1, 1, 1, 1, 2, 1, 3, 2, 1, NULL, 2, 1, NULL, N'12', NULL, 12.0, 26.0, 1, NULL, 0.637, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, 0, 2.0),
+(36, 4, 9, 7, 1, 2, NULL, 1, 3, 5, NULL, NULL, 2, NULL, 1, 5, NULL, N'5', NULL, 1.0, NULL, 4, 8.0, 5.6, 8.0, NULL, NULL, NULL, 0.7, NULL, NULL, NULL, NULL, NULL),
+(37, 2, 5, 4, 1, 3, NULL, NULL, 3, 4, NULL, NULL, 4, NULL, 1, 3, NULL, N'9', NULL, 2.0, NULL, 6, 6.0, 13.2, NULL, NULL, NULL, 6.0, NULL, NULL, NULL, 2.2, NULL, NULL),
+(38, 3, 7, 5, 1, 5, 1, 1, 5, 1, 2, 4, 1, NULL, 2, 4, 2, N'6', NULL, 17.0, 34.0, 12, NULL, 19.116, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL)
 GO
 INSERT INTO HAB_ZUSATZ (ID_HAB, ID_T_RELTABLE1, FREIDATUM1, FREITEXT1, FREINUM1, FREIBIT1) VALUES
 (1, 1, DATEADD(dd, -3, GETDATE()), N'Wertholz', 1.5, 1),
@@ -323,13 +330,16 @@ INSERT INTO HAB_RECH_DATA (ID_HAB, ID_ADR, ID_T_KAT_ADRESS, ID_VERTRAG_KOPF) VAL
 (9, 1, 1, NULL), (10, 1, 1, NULL), (11, 1, 1, NULL), (12, 1, 1, NULL), (13, 1, 1, NULL), (14, 1, 1, NULL), (15, 2, 1, NULL), (16, 2, 1, NULL),
 (17, 2, 1, NULL), (18, 2, 1, NULL), (19, 4, 1, NULL), (20, 4, 1, NULL), (21, 4, 1, NULL), (22, 4, 1, NULL), (23, 4, 1, NULL), (24, 3, 1, NULL),
 (25, 3, 1, NULL), (26, 3, 1, NULL), (27, 3, 1, NULL), (28, 1, 1, NULL), (29, 1, 1, NULL), (30, 1, 1, NULL), (31, 1, 1, NULL), (32, 2, 1, NULL),
-(33, 2, 1, NULL), (1, 10, 2, 1), (2, 10, 2, 1), (3, 10, 2, 1)
+(33, 2, 1, NULL), (1, 10, 2, 1), (2, 10, 2, 1), (3, 10, 2, 1), (34, 1, 1, NULL), (35, 1, 1, NULL), (36, 3, 1, NULL),
+(37, 2, 1, NULL), (38, 4, 1, NULL)
 GO
 INSERT INTO HAB_MANTEL (MANTEL_ID, LAENGE, DM, STK, KUBATUR, RINDE_WERT, ID_T_RINDENKENNZ, ID_T_HOLZART, ID_T_HOLZSORTE, ID_T_GKL, ID_T_STKL) VALUES
 (1, 18.0, 31.0, 1, 1.359, 2.0, 1, 1, 1, 2, 3),
 (1, 20.0, 36.0, 1, 2.036, 2.0, 1, 1, 1, 2, 4),
 (1, 17.0, 26.0, 1, 0.903, 2.0, 1, 1, 1, 3, 2),
-(1, 19.0, 40.0, 1, 2.388, 2.0, 1, 1, 1, 2, 5)
+(1, 19.0, 40.0, 1, 2.388, 2.0, 1, 1, 1, 2, 5),
+(2, 17.0, 33.0, 1, 1.454, 2.0, 1, 5, 1, 2, 4),
+(2, 18.0, 35.0, 1, 1.732, 2.0, 1, 5, 1, 2, 4)
 GO
 INSERT INTO HAB_HOEHEN_KOPF (ID, LANG_V, LANG_A_V, LANG_B_V, LANG_H, LANG_A_H, LANG_B_H, HOEHE_B_V, HOEHE_B_H, VOL_C, REDFAKTOR) VALUES
 (1, 12.0, 8.0, 4.0, 12.0, 7.5, 4.5, 1.1, 1.05, 1.5, 0.95),

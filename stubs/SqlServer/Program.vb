@@ -78,7 +78,7 @@ Public Class Connection
     Private ex As Executor
 
     Public Sub New(c As TcpClient)
-        client = c : ns = c.GetStream()
+        client = c : ns = c.GetStream() : c.NoDelay = True   ' each packet goes out in two writes; Nagle would hold the second back
     End Sub
 
     Public Sub Run()
