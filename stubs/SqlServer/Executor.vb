@@ -124,7 +124,6 @@ Public Class Executor
     ''' <summary>One plain statement: translated, run, its result set or its row count written.</summary>
     Private Sub Run(t As List(Of Tok))
         Dim tr = TranslateOf(t)
-        If Environment.GetEnvironmentVariable("STANDIN_LOG_SQL") = "1" Then Console.WriteLine("SQL: " & tr.Sql)
         Dim curCmd = If(t(0).Iz("INSERT"), &HC3, If(t(0).Iz("UPDATE"), &HC5, If(t(0).Iz("DELETE"), &HC4, If(t(0).Iz("SELECT"), &HC1, 0))))
         ' Result column names in the case written: aliases first (after AS, or a name after an expression that a
         ' comma or FROM follows), then any other use of the name.
