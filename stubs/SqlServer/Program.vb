@@ -223,80 +223,29 @@ Public Class Connection
         w.Send(ns, packetSize)
     End Sub
 
-    ''' <summary>One typed value of an RPC parameter: TYPE_INFO, then the value.</summary>
+    ''' <summary>One typed value of an RPC parameter: TYPE_INFO, then the value. The program and its tests pass
+    ''' strings (nvarchar) and bytes (varbinary), short or (max).</summary>
     Private Shared Function ReadValue(m As Byte(), ByRef p As Integer) As Object
         Dim type = m(p) : p += 1
-        Select Case type
-            Case &H26, &H68, &H6D, &H6F, &H6E, &H24   ' INTN, BITN, FLTN, DATETIMN, MONEYN, GUID
-                p += 1
-                Dim len = m(p) : p += 1
-                Dim s = p : p += len
-                If len = 0 Then Return Nothing
-                Select Case type
-                    Case &H26 : Return If(len = 1, CInt(m(s)), If(len = 2, CInt(BitConverter.ToInt16(m, s)), If(len = 4, CObj(BitConverter.ToInt32(m, s)), CObj(BitConverter.ToInt64(m, s)))))
-                    Case &H68 : Return m(s) <> 0
-                    Case &H6D : Return If(len = 4, CDbl(BitConverter.ToSingle(m, s)), BitConverter.ToDouble(m, s))
-                    Case &H6E : Return If(len = 4, BitConverter.ToInt32(m, s) / 10000D, ((CLng(BitConverter.ToInt32(m, s)) << 32) Or BitConverter.ToUInt32(m, s + 4)) / 10000D)
-                    Case &H24 : Return New Guid(m.AsSpan(s, 16)).ToString()
-                    Case Else
-                        If len = 4 Then Return New DateTime(1900, 1, 1).AddDays(BitConverter.ToUInt16(m, s)).AddMinutes(BitConverter.ToUInt16(m, s + 2))
-                        Return New DateTime(1900, 1, 1).AddDays(BitConverter.ToInt32(m, s)).AddMilliseconds(Math.Round(BitConverter.ToUInt32(m, s + 4) * 10.0 / 3))
-                End Select
-            Case &H6A, &H6C   ' DECIMALN, NUMERICN
-                p += 2
-                Dim scale = m(p + 0) : p += 1
-                Dim len = m(p) : p += 1
-                Dim s = p : p += len
-                If len = 0 Then Return Nothing
-                Dim mant(15) As Byte
-                Array.Copy(m, s + 1, mant, 0, len - 1)
-                Dim d = New Decimal(BitConverter.ToInt32(mant, 0), BitConverter.ToInt32(mant, 4), BitConverter.ToInt32(mant, 8), m(s) = 0, scale)
-                Return d
-            Case &H28   ' DATEN
-                Dim len = m(p) : p += 1
-                Dim s = p : p += len
-                If len = 0 Then Return Nothing
-                Return New DateTime(1, 1, 1).AddDays(m(s) Or (CInt(m(s + 1)) << 8) Or (CInt(m(s + 2)) << 16))
-            Case &H2A   ' DATETIME2N
-                Dim scale = m(p) : p += 1
-                Dim len = m(p) : p += 1
-                Dim s = p : p += len
-                If len = 0 Then Return Nothing
-                Dim t As Long = 0
-                For k = len - 4 To 0 Step -1 : t = (t << 8) Or m(s + k) : Next
-                Dim days = m(s + len - 3) Or (CInt(m(s + len - 2)) << 8) Or (CInt(m(s + len - 1)) << 16)
-                Return New DateTime(1, 1, 1).AddDays(days).AddTicks(t * CLng(Math.Pow(10, 7 - scale)))
-            Case &HE7, &HEF, &HA7, &HAF, &HA5, &HAD   ' n/var/char, var/binary
-                Dim maxLen = U16(m, p) : p += 2
-                Dim isText = type <> &HA5 AndAlso type <> &HAD
-                If isText Then p += 5
-                Dim data As Byte()
-                If maxLen = &HFFFF Then
-                    Dim total = BitConverter.ToInt64(m, p) : p += 8
-                    If total = -1 Then Return Nothing
-                    Dim ms As New MemoryStream()
-                    Do
-                        Dim chunk = BitConverter.ToInt32(m, p) : p += 4
-                        If chunk = 0 Then Exit Do
-                        ms.Write(m, p, chunk) : p += chunk
-                    Loop
-                    data = ms.ToArray()
-                Else
-                    Dim len = U16(m, p) : p += 2
-                    If len = &HFFFF Then Return Nothing
-                    data = m.AsSpan(p, len).ToArray() : p += len
-                End If
-                If Not isText Then Return data
-                Return If(type = &HE7 OrElse type = &HEF, Encoding.Unicode.GetString(data), Encoding.Latin1.GetString(data))
-            Case &H63, &H23, &H22   ' NTEXT, TEXT, IMAGE
-                p += 4
-                If type <> &H22 Then p += 5
-                Dim len = BitConverter.ToInt32(m, p) : p += 4
-                If len = -1 Then Return Nothing
-                Dim data = m.AsSpan(p, len).ToArray() : p += len
-                Return If(type = &H63, Encoding.Unicode.GetString(data), If(type = &H23, CObj(Encoding.Latin1.GetString(data)), data))
-            Case Else
-                Throw New NotSupportedException("TDS parameter type 0x" & type.ToString("X2"))
-        End Select
+        If type <> &HE7 AndAlso type <> &HA5 Then Throw New NotSupportedException("TDS parameter type 0x" & type.ToString("X2"))
+        Dim maxLen = U16(m, p) : p += 2
+        If type = &HE7 Then p += 5 ' collation
+        Dim data As Byte()
+        If maxLen = &HFFFF Then
+            Dim total = BitConverter.ToInt64(m, p) : p += 8
+            If total = -1 Then Return Nothing
+            Dim ms As New MemoryStream()
+            Do
+                Dim chunk = BitConverter.ToInt32(m, p) : p += 4
+                If chunk = 0 Then Exit Do
+                ms.Write(m, p, chunk) : p += chunk
+            Loop
+            data = ms.ToArray()
+        Else
+            Dim len = U16(m, p) : p += 2
+            If len = &HFFFF Then Return Nothing
+            data = m.AsSpan(p, len).ToArray() : p += len
+        End If
+        Return If(type = &HE7, CObj(Encoding.Unicode.GetString(data)), data)
     End Function
 End Class

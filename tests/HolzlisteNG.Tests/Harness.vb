@@ -54,14 +54,13 @@ Public Module Harness
     End Function
 
     ''' <summary>Starts the program as its users do, with the line as its command line, and waits for it to end.</summary>
-    Public Function RunProgram(line As String) As String
+    Public Sub RunProgram(line As String)
         Dim start As New ProcessStartInfo("mono", """" & AppDomain.CurrentDomain.BaseDirectory & "HolzlisteNG.exe"" " & line) With {.UseShellExecute = False, .RedirectStandardOutput = True}
         Using program = Process.Start(start)
-            Dim output = program.StandardOutput.ReadToEnd()
+            program.StandardOutput.ReadToEnd() ' what the stand-ins print stays out of the test report
             Check(program.WaitForExit(120000), "the program ends by itself")
-            Return output
         End Using
-    End Function
+    End Sub
 
     ''' <summary>The Excel stand-in the form prints into.</summary>
     Public Function Excel(form As F_Start) As Object
