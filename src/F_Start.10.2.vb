@@ -353,7 +353,7 @@ Partial Public Class F_Start
 
                         If lDMSZ Then
                             lDmszZeile = 0
-                            If Not String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("KUB")) And Not String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("DMSZ")) Then
+                            If Not String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("KUB").ToString) And Not String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("DMSZ").ToString) Then
                                 If ds.Tables(0).Rows(lCount)("KUB") <> 0 Then
                                     lDmszZeile = ds.Tables(0).Rows(lCount)("DMSZ") / ds.Tables(0).Rows(lCount)("KUB")
                                 End If
@@ -371,21 +371,21 @@ Partial Public Class F_Start
 
                         ' Unlike the round-wood branch, this branch keeps no diameter class
                         ' counters and uses the ZsR quantity counters.
-                        ZsKHa = ZsKHa + IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("KUB")), 0, ds.Tables(0).Rows(lCount)("KUB"))
-                        ZsKHs = ZsKHs + IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("KUB")), 0, ds.Tables(0).Rows(lCount)("KUB"))
-                        ZsMHa = ZsMHa + IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("DMSZ")), 0, ds.Tables(0).Rows(lCount)("DMSZ"))
-                        ZsMHs = ZsMHs + IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("DMSZ")), 0, ds.Tables(0).Rows(lCount)("DMSZ"))
-                        ZsRHa = ZsRHa + IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("MENGE")), 0, ds.Tables(0).Rows(lCount)("MENGE"))
-                        ZsRHs = ZsRHs + IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("MENGE")), 0, ds.Tables(0).Rows(lCount)("MENGE"))
-                        ZsSHa = ZsSHa + IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("SUMSTK")), 0, ds.Tables(0).Rows(lCount)("SUMSTK"))
-                        ZsSHs = ZsSHs + IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("SUMSTK")), 0, ds.Tables(0).Rows(lCount)("SUMSTK"))
-                        ValHa = IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("HA")), "", Trim(ds.Tables(0).Rows(lCount)("HA").ToString))
-                        ValHs = IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("HS")), "", Trim(ds.Tables(0).Rows(lCount)("HS").ToString))
+                        ZsKHa = ZsKHa + IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("KUB").ToString), 0, ds.Tables(0).Rows(lCount)("KUB"))
+                        ZsKHs = ZsKHs + IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("KUB").ToString), 0, ds.Tables(0).Rows(lCount)("KUB"))
+                        ZsMHa = ZsMHa + IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("DMSZ").ToString), 0, ds.Tables(0).Rows(lCount)("DMSZ"))
+                        ZsMHs = ZsMHs + IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("DMSZ").ToString), 0, ds.Tables(0).Rows(lCount)("DMSZ"))
+                        ZsRHa = ZsRHa + IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("MENGE").ToString), 0, ds.Tables(0).Rows(lCount)("MENGE"))
+                        ZsRHs = ZsRHs + IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("MENGE").ToString), 0, ds.Tables(0).Rows(lCount)("MENGE"))
+                        ZsSHa = ZsSHa + IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("SUMSTK").ToString), 0, ds.Tables(0).Rows(lCount)("SUMSTK"))
+                        ZsSHs = ZsSHs + IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("SUMSTK").ToString), 0, ds.Tables(0).Rows(lCount)("SUMSTK"))
+                        ValHa = IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("HA").ToString), "", Trim(ds.Tables(0).Rows(lCount)("HA").ToString))
+                        ValHs = IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("HS").ToString), "", Trim(ds.Tables(0).Rows(lCount)("HS").ToString))
 
-                        lrm = lrm + IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("KUB")), 0, ds.Tables(0).Rows(lCount)("KUB"))
-                        lfm = lfm + IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("MENGE")), 0, ds.Tables(0).Rows(lCount)("MENGE"))
-                        lstk = lstk + IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("SUMSTK")), 0, ds.Tables(0).Rows(lCount)("SUMSTK"))
-                        ldmszges = ldmszges + IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("DMSZ")), 0, ds.Tables(0).Rows(lCount)("DMSZ"))
+                        lrm = lrm + IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("KUB").ToString), 0, ds.Tables(0).Rows(lCount)("KUB"))
+                        lfm = lfm + IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("MENGE").ToString), 0, ds.Tables(0).Rows(lCount)("MENGE"))
+                        lstk = lstk + IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("SUMSTK").ToString), 0, ds.Tables(0).Rows(lCount)("SUMSTK"))
+                        ldmszges = ldmszges + IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(lCount)("DMSZ").ToString), 0, ds.Tables(0).Rows(lCount)("DMSZ"))
                         lNtitel = False
                 End Select
 

@@ -36,10 +36,10 @@ Partial Public Class F_Start
         If lRund > 0 Then
             Select Case lRund
                 Case 1
-                    ' The class row is skipped when its totals equal the category totals, since it
+                    ' The class row is skipped when its totals equal the species totals, since it
                     ' would only repeat the row below. For example, a category with a single class
                     ' writes just the category row.
-                    If ZsSGkl <> ZsSHa Or ZsKGkl <> ZsKHa Then
+                    If ZsSGkl <> ZsSHs Or ZsKGkl <> ZsKHs Then
                         objExcel.Range("A" + Trim(Str(Zeile))).Value = ValHa
                         objExcel.Range("C" + Trim(Str(Zeile))).Value = ValHs
                         objExcel.Range("E" + Trim(Str(Zeile))).Value = ValGkl

@@ -56,9 +56,9 @@ Partial Public Class F_Start
             Select Case iChange
                 Case 1
 
-                    ' Equal sums mean the GKL group spans the whole HA group, so its row would
-                    ' only repeat the top row and is skipped.
-                    If ZsSGkl = ZsSHa And ZsKGkl = ZsKHa Then
+                    ' Equal sums mean the GKL group spans the whole HS group, so its row would
+                    ' only repeat the HS row and is skipped.
+                    If ZsSGkl = ZsSHs And ZsKGkl = ZsKHs Then
                         'nur aufsummieren
                     Else
                         ' Str puts a leading space before a positive number, so Trim is needed to

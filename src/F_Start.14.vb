@@ -79,6 +79,7 @@ Partial Public Class F_Start
             If Err.Number <> 0 Then
                 MsgBox("Fehler beim Laden des Kopffeldes " & Feld & "." & vbCrLf & Err.Description)
                 On Error GoTo 0
+                Exit Sub
             End If
             For Each myDataRow In myDataSet.Tables(0).Rows
                 ' Empty values still add a comma and only the final comma is cut, so the values A,
@@ -105,6 +106,7 @@ Partial Public Class F_Start
             If Err.Number <> 0 Then
                 MsgBox("Fehler beim Laden des Kopffeldes " & Feld & "." & vbCrLf & Err.Description)
                 On Error GoTo 0
+                Exit Sub
             End If
             bFirst = True
             For Each myDataRow In myDataSet.Tables(0).Rows

@@ -69,6 +69,7 @@ Partial Public Class F_Start
             If Err.Number <> 0 Then
                 MsgBox("Fehler beim Laden des Kopffeldes " & Feld & "." & vbCrLf & Err.Description)
                 On Error GoTo 0
+                Exit Sub
             End If
 
 
@@ -106,6 +107,7 @@ Partial Public Class F_Start
             If Err.Number <> 0 Then
                 MsgBox("Fehler beim Laden des Kopffeldes " & Feld & "." & vbCrLf & Err.Description)
                 On Error GoTo 0
+                Exit Sub
             End If
 
             lFirst = True

@@ -18,6 +18,8 @@ Partial Public Class F_Start
         Dim strZeile2 As String = ""
         Dim strGMS1 As String = ""
         Dim strGMS2 As String = ""
+        Dim strNord As String = ""
+        Dim strOst As String = ""
         Dim strZeile3 As String = ""
         Dim strZeile4 As String = ""
         Dim strZeile5 As String = ""
@@ -63,6 +65,8 @@ Partial Public Class F_Start
 
             strZeile1 = IIf(sqlData.Tables(0).Rows(0).Item("COORDINATE2") & "" <> "", "Nord: " & Strings.Left(sqlData.Tables(0).Rows(0).Item("COORDINATE2") & "", 9) & " ", "")
             strGMS1 = GetGMS(sqlData.Tables(0).Rows(0).Item("COORDINATE2") & "")
+            strNord = Replace(sqlData.Tables(0).Rows(0).Item("COORDINATE2") & "", ",", ".")
+            strOst = Replace(sqlData.Tables(0).Rows(0).Item("COORDINATE1") & "", ",", ".")
             If strGMS1 <> "" Then strZeile1 = strZeile1 & "(" & strGMS1 & ") "
             strZeile2 = IIf(sqlData.Tables(0).Rows(0).Item("COORDINATE1") & "" <> "", "Ost: " & Strings.Left(sqlData.Tables(0).Rows(0).Item("COORDINATE1") & "", 9) & " ", "")
             strGMS2 = GetGMS(sqlData.Tables(0).Rows(0).Item("COORDINATE1") & "")
@@ -90,7 +94,7 @@ Partial Public Class F_Start
         End If
 
         If strFirma = "ALF" Then
-            strWert = "http://geoportal.bayern.de/bayernatlas/?X=" & strZeile1 & "&Y=" & strZeile2 & "&zoom=10&lang=de&topic=ba&bgLayer=atkis&catalogNodes=122&crosshair=marker"
+            strWert = "http://geoportal.bayern.de/bayernatlas/?X=" & strNord & "&Y=" & strOst & "&zoom=10&lang=de&topic=ba&bgLayer=atkis&catalogNodes=122&crosshair=marker"
             objExcel.Range("A" & Trim(Str(Zeile))).Select()
             objExcel.ActiveSheet.Hyperlinks.Add(Anchor:=objExcel.Selection, Address:=strWert, TextToDisplay:="Link zu Bayeratlas ...")
             Zeile = Zeile + 1

@@ -19,6 +19,8 @@ Partial Public Class F_Start
         Dim strCoord2 As String = ""
         Dim strGms1 As String = ""
         Dim strGms2 As String = ""
+        Dim strNord As String = ""
+        Dim strOst As String = ""
         Dim arrPKs(0) As String
         Dim KUB As Double
         Dim STK As Long
@@ -78,6 +80,9 @@ Partial Public Class F_Start
             ' "48.1234567" becomes "48.123456".
             strCoord1 = IIf(dsSql.Tables(0).Rows(0).Item("COORDINATE2") & "" <> "", "Nord: " & VB.Left(dsSql.Tables(0).Rows(0).Item("COORDINATE2") & "", 9) & " ", "")
             strGms1 = GetGMS(dsSql.Tables(0).Rows(0).Item("COORDINATE2") & "")
+            ' The map link takes the bare numbers with a decimal point.
+            strNord = Replace(dsSql.Tables(0).Rows(0).Item("COORDINATE2") & "", ",", ".")
+            strOst = Replace(dsSql.Tables(0).Rows(0).Item("COORDINATE1") & "", ",", ".")
 
             If strGms1 <> "" Then
                 strCoord1 = strCoord1 & "(" & strGms1 & ") "
@@ -154,7 +159,7 @@ Partial Public Class F_Start
         ' For this one customer a hyperlink row follows the pile. Hyperlinks.Add anchors on the
         ' selection, so the target cell is selected first.
         If strFirma = "MIBELIX" Then
-            PKs = "http://geoportal.bayern.de/bayernatlas/?X=" & strCoord1 & "&Y=" & strCoord2 & "&zoom=10&lang=de&topic=ba&bgLayer=atkis&catalogNodes=122&crosshair=marker"
+            PKs = "http://geoportal.bayern.de/bayernatlas/?X=" & strNord & "&Y=" & strOst & "&zoom=10&lang=de&topic=ba&bgLayer=atkis&catalogNodes=122&crosshair=marker"
             objExcel.Range("A" & VB.Trim(Str(Zeile))).Select()
             Dim xl_Link As Object = objExcel.ActiveSheet.Hyperlinks
             xl_Link.Add(Anchor:=objExcel.Selection, Address:=PKs, TextToDisplay:="Link zu Bayeratlas ...")
@@ -188,8 +193,8 @@ Partial Public Class F_Start
                 C1 = strCoord
 
 
-                Grad = Int(C1)
-                Rest1 = (C1 - Grad) * 60
+                Grad = Fix(C1)
+                Rest1 = Math.Abs(C1 - Grad) * 60
 
                 Min = Int(Rest1)
                 Rest2 = (Rest1 - Min) * 60

@@ -12,6 +12,8 @@ Private Sub WritePolter(ByVal strPolter As String, ByVal ID_Log As String)
     Dim strKoordinateUNau2 As String = ""
     Dim strKoordinate_N As String = ""
     Dim strKoordinate_O As String = ""
+    Dim strNord As String = ""
+    Dim strOst As String = ""
     Dim strLagerplatz As String = ""
     Dim strAbfuhrstatus As String = ""
     Dim strWegezustand As String = ""
@@ -76,6 +78,8 @@ Private Sub WritePolter(ByVal strPolter As String, ByVal ID_Log As String)
         ' to 9 characters, e.g. "48.123456789" becomes "48.123456".
         strKoordinateUNau1 = IIf(ds.Tables(0).Rows(0).Item("COORDINATE2") & "" <> "", "Nord: " & Strings.Left(ds.Tables(0).Rows(0).Item("COORDINATE2") & "", 9) & " ", "")
         strKoordinate_N = GetGMS(ds.Tables(0).Rows(0).Item("COORDINATE2") & "")
+        strNord = Replace(ds.Tables(0).Rows(0).Item("COORDINATE2") & "", ",", ".")
+        strOst = Replace(ds.Tables(0).Rows(0).Item("COORDINATE1") & "", ",", ".")
         If strKoordinate_N <> "" Then
             strKoordinateUNau1 = strKoordinateUNau1 & "(" & strKoordinate_N & ") "
         End If
@@ -145,8 +149,8 @@ Private Sub WritePolter(ByVal strPolter As String, ByVal ID_Log As String)
         Zeile = Zeile + 1
     End If
     If strFirma = "MIBELIX" Then
-        ' The link is built from the same north and east display text written above.
-        strUmbruch = "http://geoportal.bayern.de/bayernatlas/?X=" & strKoordinateUNau1 & "&Y=" & strKoordinateUNau2 & "&zoom=10&lang=de&topic=ba&bgLayer=atkis&catalogNodes=122&crosshair=marker"
+        ' The link takes the bare north and east numbers, with a decimal point.
+        strUmbruch = "http://geoportal.bayern.de/bayernatlas/?X=" & strNord & "&Y=" & strOst & "&zoom=10&lang=de&topic=ba&bgLayer=atkis&catalogNodes=122&crosshair=marker"
         ' The cell is selected because Hyperlinks.Add anchors on the current selection.
         objExcel.Range("A" & Trim(Str(Zeile)), mvarMissing).Select()
 
@@ -167,8 +171,8 @@ Private Function GetGMS(ByVal strCoord As String) As String
     Try
         If CDbl(strCoord) > -100 And CDbl(strCoord) < 100 Then
             Dim dblCoord As Double = strCoord
-            Dim shtGrad As Short = Int(dblCoord)
-            Dim dblMinuten As Double = ((dblCoord - shtGrad) * 60)
+            Dim shtGrad As Short = Fix(dblCoord)
+            Dim dblMinuten As Double = (Math.Abs(dblCoord - shtGrad) * 60)
             Dim shtMinuten As Short = Int(dblMinuten)
             Dim dblSekunden As Double = ((dblMinuten - shtMinuten) * 60)
             GetGMS = shtGrad & "° " & shtMinuten & "' " & Math.Round(dblSekunden, 2) & "''"

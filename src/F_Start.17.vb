@@ -57,13 +57,14 @@ Partial Public Class F_Start
                 DS = sql.Execute(strSQL)
 
                 ' An aggregate without GROUP BY returns one row even when nothing matches. The
-                ' ISNULL wrappers then turn the empty sums into 0.
+                ' ISNULL wrappers then turn the empty sums into 0; the two sums without one are
+                ' read as 0 here.
                 If DS.Tables(0).Rows.Count > 0 Then
                     dblLaenge = DS.Tables(0).Rows(0)("GLAENGE")
-                    dblLenkub = DS.Tables(0).Rows(0)("GLENDKUB")
+                    dblLenkub = IIf(IsDBNull(DS.Tables(0).Rows(0)("GLENDKUB")), 0, DS.Tables(0).Rows(0)("GLENDKUB"))
                     dblGesStk = DS.Tables(0).Rows(0)("GSTK")
                     dblGesKub = DS.Tables(0).Rows(0)("GKUB")
-                    dblGStkMitFolge = DS.Tables(0).Rows(0)("GStkMitFolge")
+                    dblGStkMitFolge = IIf(IsDBNull(DS.Tables(0).Rows(0)("GStkMitFolge")), 0, DS.Tables(0).Rows(0)("GStkMitFolge"))
                 End If
 
                 ' Same joins and filter as the first query. The value read here replaces the

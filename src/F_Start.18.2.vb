@@ -46,13 +46,14 @@ Partial Public Class F_Start
                 ds = sql.Execute(strSelect)
 
                 ' An aggregate without GROUP BY returns exactly one row, even when nothing
-                ' matches. The ISNULL wrappers then turn empty sums into 0.
+                ' matches. The ISNULL wrappers then turn empty sums into 0; the two sums without
+                ' one are read as 0 here.
                 If ds.Tables(0).Rows.Count > 0 Then
                     gLaenge = ds.Tables(0).Rows(0).Item("GLAENGE")
-                    GLendKup = ds.Tables(0).Rows(0).Item("GLENDKUB")
+                    GLendKup = IIf(IsDBNull(ds.Tables(0).Rows(0).Item("GLENDKUB")), 0, ds.Tables(0).Rows(0).Item("GLENDKUB"))
                     GStk = ds.Tables(0).Rows(0).Item("GSTK")
                     GKub = ds.Tables(0).Rows(0).Item("GKUB")
-                    Gstkmitfolge = ds.Tables(0).Rows(0).Item("GStkMitFolge")
+                    Gstkmitfolge = IIf(IsDBNull(ds.Tables(0).Rows(0).Item("GStkMitFolge")), 0, ds.Tables(0).Rows(0).Item("GStkMitFolge"))
                 End If
 
                 strSelect = "Select isnull(SUM(LAENGE*KUBATUR),0) As GLENKUB  " & vbCr

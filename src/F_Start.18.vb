@@ -71,7 +71,7 @@ Partial Public Class F_Start
         ' otherwise. strWhere follows WHERE and precedes AND, so it must be a non-empty condition.
         sqlText = "SELECT SUM(HAB.KUBATUR) AS  " & IIf(strLANGUAGE = "DE", "[Gesamtkubatur (Fm)]", "[" & LoadString(576) & "]") & ",  " &
              "SUM(HAB.STK) AS " & IIf(strLANGUAGE = "DE", "[Gesamtstück (STK)]", "[" & LoadString(573) & "]") & ",  " &
-             "(SELECT SUM(MENGE_RM) FROM HAB LEFT JOIN T_ME on T_ME.ID = HAB.ID_T_ME  " & strJOIN1 & "WHERE " & strWhere & " AND T_ME.RM = 1) AS " & IIf(strLANGUAGE = "DE", "[GesamtRaummeter (RM)]", "[" & LoadString(573) & "]") & ",  " &
+             "(SELECT SUM(MENGE_RM) FROM HAB LEFT JOIN T_ME on T_ME.ID = HAB.ID_T_ME  " & strJOIN1 & "WHERE " & strWhere & " AND T_ME.RM = 1) AS " & IIf(strLANGUAGE = "DE", "[GesamtRaummeter (RM)]", "[" & LoadString(910) & "]") & ",  " &
              "(SELECT SUM(MENGE_SRM) FROM HAB LEFT JOIN T_ME on T_ME.ID = HAB.ID_T_ME  " & strJOIN1 & "WHERE " & strWhere & " AND T_ME.SRM = 1) AS " & IIf(strLANGUAGE = "DE", "[GesamtSchüttraummeter (SRm)]", "[" & LoadString(911) & "]") & ",  " &
              "(SELECT SUM(MENGE_ATTO) FROM HAB LEFT JOIN T_ME on T_ME.ID = HAB.ID_T_ME  " & strJOIN1 & "WHERE " & strWhere & " AND T_ME.ATTO = 1)  AS " & IIf(strLANGUAGE = "DE", "[GesamtAtrotonnen (To)]", "[" & LoadString(912) & "]") & ",  " &
              "(SELECT SQRT((SUM(KUBATUR)*10000*4)/(SUM(LAENGE * case when stk > 1 then stk else 1 end) *3.1416)) FROM HAB left join T_KLST On T_KLST.ID = HAB.ID_T_KLST " & strJOIN1 & "WHERE " & strWhere & " AND LAENGE > 0 AND ID_T_ERFASSUNGSART in (select ID from T_ERFASSUNGSART where T_ERFASSUNGSART.EINZELSTAMM_CALC = 1))  AS " & IIf(strLANGUAGE = "DE", "[D-DM Rundholz (cm)]", "[" & LoadString(1976) & "]") & ",  " &

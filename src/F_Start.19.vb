@@ -66,7 +66,7 @@ Partial Public Class F_Start
         ' become the Excel labels in column A.
         cmdCommand = "SELECT SUM(HAB.KUBATUR) AS  " & IIf(strLANGUAGE = "DE", "[Gesamtkubatur (Fm)]", "[" & LoadString(576) & "]") & ",  " &
             "SUM(HAB.STK) AS " & IIf(strLANGUAGE = "DE", "[Gesamtstück (STK)]", "[" & LoadString(573) & "]") & ",  " &
-            "(SELECT SUM(MENGE_RM) FROM HAB LEFT JOIN T_ME on T_ME.ID = HAB.ID_T_ME  " & strFrom & "WHERE " & strWhere & " AND T_ME.RM = 1) AS " & IIf(strLANGUAGE = "DE", "[GesamtRaummeter (RM)]", "[" & LoadString(573) & "]") & ",  " &
+            "(SELECT SUM(MENGE_RM) FROM HAB LEFT JOIN T_ME on T_ME.ID = HAB.ID_T_ME  " & strFrom & "WHERE " & strWhere & " AND T_ME.RM = 1) AS " & IIf(strLANGUAGE = "DE", "[GesamtRaummeter (RM)]", "[" & LoadString(910) & "]") & ",  " &
             "(SELECT SUM(MENGE_SRM) FROM HAB LEFT JOIN T_ME on T_ME.ID = HAB.ID_T_ME  " & strFrom & "WHERE " & strWhere & " AND T_ME.SRM = 1) AS " & IIf(strLANGUAGE = "DE", "[GesamtSchüttraummeter (SRm)]", "[" & LoadString(911) & "]") & ",  " &
             "(SELECT SUM(MENGE_ATTO) FROM HAB LEFT JOIN T_ME on T_ME.ID = HAB.ID_T_ME  " & strFrom & "WHERE " & strWhere & " AND T_ME.ATTO = 1)  AS " & IIf(strLANGUAGE = "DE", "[GesamtAtrotonnen (To)]", "[" & LoadString(912) & "]") & ",  " &
             "(SELECT SQRT((SUM(KUBATUR)*10000*4)/(SUM(LAENGE * case when stk > 1 then stk else 1 end) *3.1416)) FROM HAB left join T_KLST On T_KLST.ID = HAB.ID_T_KLST " & strFrom & "WHERE " & strWhere & " AND LAENGE > 0 AND ID_T_ERFASSUNGSART in (select ID from T_ERFASSUNGSART where T_ERFASSUNGSART.EINZELSTAMM_CALC = 1))  AS " & IIf(strLANGUAGE = "DE", "[D-DM Rundholz (cm)]", "[" & LoadString(1976) & "]") & ",  " &
@@ -78,7 +78,7 @@ Partial Public Class F_Start
         ' This increment leaves one empty row between the list above and the totals block.
         Zeile = Zeile + 1
         If dsKub.Tables(0).Rows.Count > 0 Then
-            For rowindex = 0 To 6
+            For rowindex = 0 To 7
                 ' A NULL total becomes "" here, so totals with no matching rows are skipped. Zeile
                 ' only advances for written totals, so no gaps appear.
                 If dsKub.Tables(0).Rows(0).Item(rowindex) & "" <> "" Then
@@ -86,7 +86,7 @@ Partial Public Class F_Start
                     ' cell address is valid, e.g. "A12".
                     objExcel.Range("A" & Trim(Str(Zeile)), "E" & Trim(Str(Zeile))).Font.Bold = True
                     ' Formats follow the column order of the query: 0 volume, 1 pieces, 2 RM, 3
-                    ' SRM, 4 tonnes, 5 diameter, 6 length.
+                    ' SRM, 4 tonnes, 5 diameter, 6 length, 7 average volume.
                     Select Case rowindex
                         Case 0, 7
                             objExcel.Range("E" & Trim(Str(Zeile))).NumberFormat = strFormat

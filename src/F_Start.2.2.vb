@@ -127,12 +127,12 @@ Partial Public Class F_Start
             listView1.Clear()
             i = 0
             If Not ds Is Nothing AndAlso ds.Tables.Count > 0 Then
-                listView1.Columns.Add(LoadString(432)) 'ID
-                listView1.Columns.Add(LoadString(434)) 'Name
-                listView1.Columns.Add(LoadString(573)) 'Datum
-                listView1.Columns.Add(LoadString(576)) 'Stück
-                listView1.Columns.Add(LoadString(519)) 'Kubatur
-                listView1.Columns.Add(LoadString(100)) 'Waldbesitzer
+                listView1.Columns.Add(LoadString(432)) 'Liste
+                listView1.Columns.Add(LoadString(434)) 'Datum
+                listView1.Columns.Add(LoadString(573)) 'Stück
+                listView1.Columns.Add(LoadString(576)) 'Kubatur
+                listView1.Columns.Add(LoadString(519)) 'Waldbesitzer
+                listView1.Columns.Add(LoadString(100)) 'EMail WB
 
                 i = 0
 
@@ -267,6 +267,8 @@ Partial Public Class F_Start
         Dim strKopfID As String
         Dim strWhere As String = ""
         Dim ID_RECH_KOPF As String = param.ID_Beleg_Kopf
+        ' The piles of a document are only those of its own logs.
+        Dim strBelegFilter As String = ""
 
         lblLos.Items.Clear()
 
@@ -305,6 +307,7 @@ Partial Public Class F_Start
                 strJoin = " INNER JOIN POLTER P ON P.ID = HAB.ID_POLTER"
                 strWhere = " P.ID = " & ID_RECH_KOPF & " AND HAB_KOPF.ID = " & Trim(strKopfID) & " "
         End Select
+        If strWhere <> "" And param.BELEGART <> "" And param.BELEGART <> "HAB" Then strBelegFilter = strJoin & " where " & strWhere
 
 
         If optLos.Checked = True Then
@@ -325,11 +328,13 @@ Partial Public Class F_Start
                         "                        from Polter inner join HAB on HAB.ID_Polter = Polter.ID " & vbCrLf &
                         "                        inner join HAB_KOPF on HAB_KOPF.ID = HAB.ID_HAB_KOPF and HAB_KOPF.ID = '" & Trim(strKopfID) & "' " & vbCrLf &
                         "                        inner join t_habart on t_habart.id = hab.id_t_habart AND t_habart.Lang = '" & cmbListenart.Text.Replace("'", "''") & "' " & vbCrLf &
+                        "                        " & strBelegFilter & vbCrLf &
                         "                        ORDER BY Polter.nummer"
                 Else
                     strSQL = "select distinct Polter.nummer as POLTNR " & vbCrLf &
                         "                        from Polter inner join HAB on HAB.ID_Polter = Polter.ID " & vbCrLf &
                         "                        inner join HAB_KOPF on HAB_KOPF.ID = HAB.ID_HAB_KOPF and HAB_KOPF.ID = '" & Trim(strKopfID) & "' " & vbCrLf &
+                        "                        " & strBelegFilter & vbCrLf &
                         "                        ORDER BY Polter.nummer"
                 End If
             End If

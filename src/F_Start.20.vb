@@ -164,6 +164,7 @@ Partial Public Class F_Start
             MessageBox.Show("Fehler: Parameter " + iComment + " ist falsch. Bitte kontrollieren und ggf. korrigieren.", "WinforstPro NG", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
             Me.Close()
+            Exit Sub
         End If
 
         Dim belegart As String

@@ -54,6 +54,10 @@ Partial Public Class F_Start
             If Directory.GetFiles(flbVorlagen.InitialDirectory, flbVorlagen.FileName).Count > 1 Then
                 If flbVorlagen.ShowDialog() = DialogResult.OK Then
                     strVorlage = flbVorlagen.FileName
+                Else
+                    ' Without a chosen template the form closes, as when none matches.
+                    Me.Close()
+                    Return
                 End If
             Else
                 Try

@@ -27,7 +27,7 @@ Partial Public Class F_Start
             bStart = True
         Catch ex As Exception
             Try
-                objExcel = CType(CreateObject("", "Excel.Application"), Excel.Application)
+                objExcel = CType(CreateObject("Excel.Application"), Excel.Application)
                 bStart = True
             Catch ex1 As Exception
                 MsgBox("Excel konnte nicht gestartet werden.")
@@ -51,11 +51,13 @@ Partial Public Class F_Start
             flbVorlagen.Filter = "Excel Vorlagen mit Makro (*.xlt;*.xltm)|*.XLT;*.XLTM"
             flbVorlagen.RestoreDirectory = True
             Dim lVorlagen As Integer = Directory.GetFiles(flbVorlagen.InitialDirectory, flbVorlagen.FileName).Count
-            ' Several matches let the user choose. If the dialog is cancelled, strVorlage keeps
-            ' its previous value.
+            ' Several matches let the user choose. If the dialog is cancelled, the form closes.
             If lVorlagen > 1 Then
                 If flbVorlagen.ShowDialog = DialogResult.OK Then
                     strVorlage = flbVorlagen.FileName
+                Else
+                    Me.Close()
+                    Exit Sub
                 End If
             Else
                 ' First throws when nothing matches, which closes the form.

@@ -393,6 +393,7 @@ Partial Public Class F_Start
             objExcel.ActiveSheet.ExportAsFixedFormat(Type:=Microsoft.Office.Interop.Excel.XlFixedFormatType.xlTypePDF, Filename:=Dateipfad & Dateiname, Quality:=Microsoft.Office.Interop.Excel.XlFixedFormatQuality.xlQualityStandard, IncludeDocProperties:=True, IgnorePrintAreas:=False, OpenAfterPublish:=False)
         Catch objException As Exception
             MsgBox(LoadString(204) & " " & LoadString(814) & " " & LoadString(9) & ": " & objException.Message)
+            Exit Sub
         End Try
 
         Select Case strBelegart
@@ -419,6 +420,8 @@ Partial Public Class F_Start
 
         Catch objException As Exception
             MsgBox(LoadString(204) & " " & LoadString(814) & " " & LoadString(9) & ": " & objException.Message)
+            objExcel.Application.DisplayAlerts = True
+            Exit Sub
         End Try
 
         Select Case strBelegart
@@ -445,6 +448,8 @@ Partial Public Class F_Start
 
         Catch objException As Exception
             MsgBox(LoadString(204) & " " & LoadString(814) & " " & LoadString(9) & ": " & objException.Message)
+            objExcel.Application.DisplayAlerts = True
+            Exit Sub
         End Try
 
         Select Case strBelegart

@@ -107,6 +107,7 @@ Partial Public Class F_Start
 
 
             If WriteToFileSystem Then
+                Directory.CreateDirectory(Path.GetDirectoryName(strPath))
                 File.WriteAllBytes(strPath, data)
                 strSQL = "if not exists (select id from RECH_KOPF_DOKUMENTE where ID_RECH_KOPF = @ID) begin insert into RECH_KOPF_DOKUMENTE (ID_RECH_KOPF) VALUES (@ID) end
                     UPDATE RECH_KOPF_DOKUMENTE set LIEFER_DOKUMENT = @FileName where RECH_KOPF_DOKUMENTE.ID_RECH_KOPF = @ID"
@@ -251,7 +252,7 @@ Partial Public Class F_Start
     End Sub
 
     Private Sub Mailversand()
-        Dim OLApp As New Outlook.Application
+        Dim OLApp As Outlook.Application
         Dim MP As Outlook._MailItem
         Dim Dateiname As String
         Dim Dokument As String
@@ -260,6 +261,7 @@ Partial Public Class F_Start
 
         'OBJEKTE ERSTELLEN
         Try
+            OLApp = New Outlook.Application
             MP = OLApp.CreateItem(Outlook.OlItemType.olMailItem)
         Catch ex As Exception
             MsgBox("Kein Outlook verfügbar! " & vbCr & ex.Message)
@@ -268,7 +270,7 @@ Partial Public Class F_Start
 
         'EINZELEINSTELLUNGEN OUTLOOK TEIL I
         strTemp = Path.GetTempPath
-        Dateiname = strListe.Replace("/", "") & ".pdf"
+        Dateiname = String.Join("", strListe.Split(Path.GetInvalidFileNameChars())) & ".pdf"
         objExcel.ActiveSheet.ExportAsFixedFormat(Type:=Excel.XlFixedFormatType.xlTypePDF, Filename:=strTemp & Dateiname, Quality:=Excel.XlFixedFormatQuality.xlQualityStandard, IncludeDocProperties:=False, IgnorePrintAreas:=False, OpenAfterPublish:=False)
 
         'EINZELEINSTELLUNGEN OUTLOOK TEIL II

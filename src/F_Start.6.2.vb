@@ -100,8 +100,7 @@ Partial Public Class F_Start
                     End If
 
                     ' This builds the relative target, such as "X\LIEFER\Liefer_123.pdf" for
-                    ' address type X and number 123. The LIEFER folder must already exist, because
-                    ' File.WriteAllBytes does not create folders.
+                    ' address type X and number 123. Its folder is created when it is missing.
                     strSql = "select CONCAT(tka.typ,'\LIEFER\Liefer_',rk.NUMMER,'.pdf') as FilenameZusammengesetzt, CONCAT('Liefer_',rk.NUMMER,'.pdf') as Filename From RECH_KOPF rk inner join T_KAT_ADRESS tka on tka.ID = rk.ID_T_KAT_ADRESS where rk.id = " + SqlText(id)
                     ds = sql.Execute(strSql)
                     For Each s As DataRow In ds.Tables(0).Rows
@@ -114,6 +113,7 @@ Partial Public Class F_Start
             End If
 
             If i = True Then
+                IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(pfad))
                 IO.File.WriteAllBytes(pfad, dataPDF)
 
                 ' In file system mode only the name is stored, and LIEFER_DOKUMENT_FILE is left as
@@ -288,11 +288,13 @@ Partial Public Class F_Start
 
     Private Sub Mailversand()
         Dim strTempDir, strFileAttachDisplayName As String
-        Dim objApp As New Outlook.Application
+        Dim objApp As Outlook.Application
         Dim objMail As Outlook._MailItem
         Dim strFileAttach, strDisplayName As String
         Try
-            ' If Outlook cannot create a mail item, the method leaves before any PDF is exported.
+            ' If Outlook cannot start or create a mail item, the method leaves before any PDF is
+            ' exported.
+            objApp = New Outlook.Application
             objMail = objApp.CreateItem(Outlook.OlItemType.olMailItem)
         Catch ex As Exception
             MsgBox("Kein Outlook verfügbar! " & vbCr & ex.Message)
@@ -300,8 +302,8 @@ Partial Public Class F_Start
         End Try
 
         strTempDir = System.IO.Path.GetTempPath
-        ' "/" is removed because it cannot appear in a file name, so "A/B" becomes "AB.pdf".
-        strFileAttachDisplayName = strListe.Replace("/", "") & ".pdf"
+        ' Characters that cannot appear in a file name are removed, so "A/B" becomes "AB.pdf".
+        strFileAttachDisplayName = String.Join("", strListe.Split(System.IO.Path.GetInvalidFileNameChars())) & ".pdf"
 
 
         objExcel.ActiveSheet.ExportAsFixedFormat(Type:=Excel.XlFixedFormatType.xlTypePDF, Filename:=strTempDir & strFileAttachDisplayName, Quality:=Excel.XlFixedFormatQuality.xlQualityStandard, IncludeDocProperties:=False, IgnorePrintAreas:=False, OpenAfterPublish:=False)

@@ -91,7 +91,7 @@ Partial Public Class F_Start
                     objExcel.Range("A" & Zeile).Select()
                     objExcel.ActiveSheet.Paste()
 
-                    Zeile = Zeile + (KopfKopieEnd - KopfKopieStart)
+                    Zeile = Zeile + (KopfKopieEnd - KopfKopieStart) + 1
                 End If
 
                 lFirstLoop = False

@@ -269,7 +269,7 @@ Partial Public Class F_Start
             objExcel.Application.DisplayAlerts = False
             objExcel.ActiveWorkbook.SaveAs(strParamSpeicherpfad + strParamBereitstellungsmeldung + "_" + strParamListe + ".xlsx", FileFormat:=objExcel.xlOpenXMLWorkbook,
                                                CreateBackup:=False)
-            objExcel.Application.DisplayAlerts = False
+            objExcel.Application.DisplayAlerts = True
         End If
     End Sub
 

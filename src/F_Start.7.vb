@@ -783,8 +783,8 @@ Partial Public Class F_Start
                 objExcel.Range("J" & Trim(Str(sZeileWaldort)) & ":J" & Trim(Str(Zeile - 1))).Select()
                 objExcel.Selection.NumberFormat = strFormat
             Case 7
-                objExcel.Range("F" & Trim(Str(sZeileWaldort)) & ":I" & Trim(Str(Zeile - 1))).Select()
-                objExcel.Selection.NumberFormat = "0.000"
+                objExcel.Range("F" & Trim(Str(sZeileWaldort)) & ":H" & Trim(Str(Zeile - 1))).Select()
+                objExcel.Selection.NumberFormat = "0.00"
                 objExcel.Range("H" & Trim(Str(sZeileWaldort)) & ":H" & Trim(Str(Zeile - 1))).Select()
                 objExcel.Selection.NumberFormat = strFormat
         End Select

@@ -872,8 +872,8 @@ Partial Public Class F_Start
 
 
             Case 7
-                objExcel.Range("F" & Trim(Str(nbuchzahl)) & ":I" & Trim(Str(Zeile - 1))).Select
-                objExcel.Selection.NumberFormat = "0.000"
+                objExcel.Range("F" & Trim(Str(nbuchzahl)) & ":H" & Trim(Str(Zeile - 1))).Select
+                objExcel.Selection.NumberFormat = "0.00"
                 objExcel.Range("H" & Trim(Str(nbuchzahl)) & ":H" & Trim(Str(Zeile - 1))).Select
                 objExcel.Selection.NumberFormat = strFormat
 

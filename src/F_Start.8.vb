@@ -161,11 +161,11 @@ Partial Public Class F_Start
 
 
         ' Chr(77) is "M", so the range runs from A to M plus one column for each extra header. For
-        ' example, i = 2 gives "A5:O5" on row 5.
-        strRange = "A" & Trim(Str(Zeile)) & ":" & Chr(77 + i) & Trim(Str(Zeile))
+        ' example, i = 2 gives "A5:O5" on row 5; past Z the letters go on with AA.
+        strRange = "A" & Trim(Str(Zeile)) & ":" & IIf(i > 13, "A" & Chr(77 + i - 26), Chr(77 + i)) & Trim(Str(Zeile))
         objExcel.Range(strRange).Font.Bold = True
 
-        strRange = "A" & Trim(Str(Zeile)) & ":" & Chr(77 + i) & Trim(Str(Zeile))
+        strRange = "A" & Trim(Str(Zeile)) & ":" & IIf(i > 13, "A" & Chr(77 + i - 26), Chr(77 + i)) & Trim(Str(Zeile))
         objExcel.Range(strRange).Font.Bold = True
 
         ' The lines above and below cover the same range that was made bold.

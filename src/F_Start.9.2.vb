@@ -173,10 +173,11 @@ Partial Public Class F_Start
             Next
         End If
         ' Chr(77) is "M", so the bold range always reaches at least column M and grows by one
-        ' column per extra title. For example, with Zeile = 5 and i = 2 it is "A5:O5".
-        strString = "A" & Trim(Str(Zeile)) & ":" & Chr(77 + i) & Trim(Str(Zeile))
+        ' column per extra title. For example, with Zeile = 5 and i = 2 it is "A5:O5"; past Z
+        ' the letters go on with AA.
+        strString = "A" & Trim(Str(Zeile)) & ":" & IIf(i > 13, "A" & Chr(77 + i - 26), Chr(77 + i)) & Trim(Str(Zeile))
         objExcel.Range(strString).Font.Bold = True
-        strString = "A" & Trim(Str(Zeile)) & ":" & Chr(77 + i) & Trim(Str(Zeile))
+        strString = "A" & Trim(Str(Zeile)) & ":" & IIf(i > 13, "A" & Chr(77 + i - 26), Chr(77 + i)) & Trim(Str(Zeile))
         objExcel.Range(strString).Font.Bold = True
         ' The border is drawn on the same range that was made bold.
         WriteStrichObenUnten(strString)

@@ -409,7 +409,7 @@ Partial Public Class F_Start
                         If lDMSZ = True Then
                             DMSZ = 0
                             'falls Übergabe im DB NULL, dann Umwandlung zu 0
-                            If String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("KUB")) = False And String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("DMSZ")) = False Then
+                            If String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("KUB").ToString) = False And String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("DMSZ").ToString) = False Then
                                 If ds.Tables(0).Rows(k).Item("KUB") <> 0 Then
                                     DMSZ = (ds.Tables(0).Rows(k).Item("DMSZ")) / ds.Tables(0).Rows(k).Item("KUB")
                                 End If
@@ -429,24 +429,24 @@ Partial Public Class F_Start
                         End If
 
                         '...Zwischensummen aufaddieren
-                        ZsKHa = ZsKHa + (IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("KUB")) = True, 0, ds.Tables(0).Rows(k).Item("KUB")))
-                        ZsKHs = ZsKHs + (IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("KUB")) = True, 0, ds.Tables(0).Rows(k).Item("KUB")))
-                        ZsMHa = ZsMHa + (IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("DMSZ")) = True, 0, ds.Tables(0).Rows(k).Item("DMSZ")))
-                        ZsMHs = ZsMHs + (IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("DMSZ")) = True, 0, ds.Tables(0).Rows(k).Item("DMSZ")))
-                        ZsRHa = ZsRHa + (IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("MENGE")) = True, 0, ds.Tables(0).Rows(k).Item("MENGE")))
-                        ZsRHs = ZsRHs + (IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("MENGE")) = True, 0, ds.Tables(0).Rows(k).Item("MENGE")))
-                        ZsSHa = ZsSHa + (IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("SUMSTK")) = True, 0, ds.Tables(0).Rows(k).Item("SUMSTK")))
-                        ZsSHs = ZsSHs + (IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("SUMSTK")) = True, 0, ds.Tables(0).Rows(k).Item("SUMSTK")))
+                        ZsKHa = ZsKHa + (IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("KUB").ToString) = True, 0, ds.Tables(0).Rows(k).Item("KUB")))
+                        ZsKHs = ZsKHs + (IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("KUB").ToString) = True, 0, ds.Tables(0).Rows(k).Item("KUB")))
+                        ZsMHa = ZsMHa + (IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("DMSZ").ToString) = True, 0, ds.Tables(0).Rows(k).Item("DMSZ")))
+                        ZsMHs = ZsMHs + (IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("DMSZ").ToString) = True, 0, ds.Tables(0).Rows(k).Item("DMSZ")))
+                        ZsRHa = ZsRHa + (IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("MENGE").ToString) = True, 0, ds.Tables(0).Rows(k).Item("MENGE")))
+                        ZsRHs = ZsRHs + (IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("MENGE").ToString) = True, 0, ds.Tables(0).Rows(k).Item("MENGE")))
+                        ZsSHa = ZsSHa + (IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("SUMSTK").ToString) = True, 0, ds.Tables(0).Rows(k).Item("SUMSTK")))
+                        ZsSHs = ZsSHs + (IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("SUMSTK").ToString) = True, 0, ds.Tables(0).Rows(k).Item("SUMSTK")))
 
                         '...Gesamtsummen aufaddieren
                         ValHa = IIf(ds.Tables(0).Rows(k).Item("HA") Is Nothing = True, "", Trim$(ds.Tables(0).Rows(k).Item("HA").ToString))
                         ValHs = IIf(ds.Tables(0).Rows(k).Item("HS") Is Nothing = True, "", Trim$(ds.Tables(0).Rows(k).Item("HS").ToString))
 
-                        gkub = gkub + (IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("KUB")) = True, 0, ds.Tables(0).Rows(k).Item("KUB")))
-                        gmenge = gmenge + (IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("MENGE")) = True, 0, ds.Tables(0).Rows(k).Item("MENGE")))
-                        gestk = gestk + (IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("SUMSTK")) = True, 0, ds.Tables(0).Rows(k).Item("SUMSTK")))
+                        gkub = gkub + (IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("KUB").ToString) = True, 0, ds.Tables(0).Rows(k).Item("KUB")))
+                        gmenge = gmenge + (IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("MENGE").ToString) = True, 0, ds.Tables(0).Rows(k).Item("MENGE")))
+                        gestk = gestk + (IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("SUMSTK").ToString) = True, 0, ds.Tables(0).Rows(k).Item("SUMSTK")))
 
-                        gdmsz = gdmsz + (IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("DMSZ")) = True, 0, ds.Tables(0).Rows(k).Item("DMSZ")))
+                        gdmsz = gdmsz + (IIf(String.IsNullOrEmpty(ds.Tables(0).Rows(k).Item("DMSZ").ToString) = True, 0, ds.Tables(0).Rows(k).Item("DMSZ")))
                         lFirst = False
 
                 End Select

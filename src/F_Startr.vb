@@ -419,10 +419,11 @@ Partial Public Class F_Start
         Catch ex As Exception
             myEx = ex
             MsgBox(LoadString(204) & " " & LoadString(814) & " " & LoadString(9) & ": " & myEx.Message)
+            Exit Sub
 
         End Try
 
-        ' This step runs after the export whether or not the export raised an error.
+        ' This step runs only after a successful export.
         Select Case strBelegart
             Case "RECHNUNG"
                 'PDF-Beleg in die Datenbank speichern
@@ -448,13 +449,15 @@ Partial Public Class F_Start
                   Type.Missing, Type.Missing, False, Microsoft.Office.Interop.Excel.XlSaveAsAccessMode.xlNoChange, Type.Missing,
                   Type.Missing, Type.Missing, Type.Missing, Type.Missing)
             ' Closing with False discards changes without another save prompt; if SaveAs throws,
-            ' this line and the alert reset are skipped.
+            ' this line is skipped and the Catch resets the alerts.
             Workbook.Close(False)
             objExcel.Application.DisplayAlerts = True
 
         Catch ex As Exception
             myEx = ex
             MsgBox(LoadString(204) & " " & LoadString(814) & " " & LoadString(9) & ": " & myEx.Message)
+            objExcel.Application.DisplayAlerts = True
+            Exit Sub
 
         End Try
 
@@ -480,13 +483,15 @@ Partial Public Class F_Start
                   Type.Missing, Type.Missing, False, Microsoft.Office.Interop.Excel.XlSaveAsAccessMode.xlNoChange, Type.Missing,
                   Type.Missing, Type.Missing, Type.Missing, Type.Missing)
             ' Closing with False discards changes without another save prompt; if SaveAs throws,
-            ' this line and the alert reset are skipped.
+            ' this line is skipped and the Catch resets the alerts.
             Workbook.Close(False)
             objExcel.Application.DisplayAlerts = True
 
         Catch ex As Exception
             myEx = ex
             MsgBox(LoadString(204) & " " & LoadString(814) & " " & LoadString(9) & ": " & myEx.Message)
+            objExcel.Application.DisplayAlerts = True
+            Exit Sub
 
         End Try
 

@@ -7,12 +7,12 @@ Public Class SQL
     Dim param As New Parameter
     ''' <summary>
     ''' Shared, so all SQL objects use one connection. It is opened on the first Instance call and
-    ''' kept open.
+    ''' kept open; a connection that failed to open or was closed is replaced on the next call.
     ''' </summary>
     Private Shared myConnection As Object = Nothing
 
     Public Function Instance() As SqlConnection
-        If myConnection Is Nothing Then
+        If myConnection Is Nothing OrElse myConnection.State <> ConnectionState.Open Then
             myConnection = New SqlClient.SqlConnection(GetSqlconn())
             myConnection.Open()
         End If
@@ -38,6 +38,7 @@ Public Class SQL
         ' Only the listed keys are kept, matched case-insensitively by prefix. All other entries
         ' are dropped.
         For i = 0 To UBound(arrConnParam)
+            arrConnParam(i) = Trim(arrConnParam(i))
             If UCase(Left(arrConnParam(i), 15)) = UCase("Initial Catalog") Then
                 s_Connection = s_Connection & IIf(s_Connection = "", "", ";") & arrConnParam(i)
             ElseIf UCase(Left(arrConnParam(i), 11)) = UCase("Data Source") Then
@@ -48,9 +49,12 @@ Public Class SQL
                 ' Spaces around the value are dropped, so "Password = abc" becomes "Password=abc".
                 s_Connection = s_Connection & IIf(s_Connection = "", "", ";") & "Password=" & Trim(Mid(arrConnParam(i), InStr(arrConnParam(i), "=") + 1))
             ElseIf UCase(Left(arrConnParam(i), 19)) = UCase("Integrated Security") Then
-                ' Any Integrated Security entry becomes Trusted_Connection=Yes, whatever its
-                ' value.
-                s_Connection = s_Connection & IIf(s_Connection = "", "", ";") & "Trusted_Connection=Yes"
+                ' Integrated Security=True, Yes or SSPI becomes Trusted_Connection=Yes; False or No
+                ' keeps the SQL login.
+                Select Case UCase(Trim(Mid(arrConnParam(i), InStr(arrConnParam(i), "=") + 1)))
+                    Case "TRUE", "YES", "SSPI"
+                        s_Connection = s_Connection & IIf(s_Connection = "", "", ";") & "Trusted_Connection=Yes"
+                End Select
             ElseIf UCase(Left(arrConnParam(i), 21)) = UCase("Persist Security Info") Then
                 s_Connection = s_Connection & IIf(s_Connection = "", "", ";") & arrConnParam(i)
             End If
@@ -104,6 +108,7 @@ Public Class SQL
         Dim ConnParam = param.SQL_ConnectionString
         Dim arrConnParam() = Split(ConnParam, ";")
         For i = 0 To UBound(arrConnParam)
+            arrConnParam(i) = Trim(arrConnParam(i))
             If UCase(Left(arrConnParam(i), 15)) = UCase("Initial Catalog") Then
                 ' Takes the text after the first "=". For "Initial Catalog=Holz" that is Mid(s,
                 ' 17, 20 - 16) = "Holz".

@@ -98,6 +98,21 @@ Public Class PrintTests
         form.Close()
     End Sub
 
+    Public Sub StackedWoodWithoutQuantityAndTotalsInAnotherLanguage()
+        Query("UPDATE HAB SET MENGE = NULL WHERE ID = 10")
+        Try
+            Dim form = Print("HL 101")
+            Equal(40.0, Total(form, "GesamtSchüttraummeter (SRm)"), "a stacked group whose quantity is empty")
+            form.Close()
+        Finally
+            Query("UPDATE HAB SET MENGE = 40.0 WHERE ID = 10")
+        End Try
+        ' Any language other than "DE" takes the total labels from the strings.
+        Dim other = Print("HL 101", Sub(f) f.strLANGUAGE = "de")
+        Equal(36.0, Total(other, "Rm"), "the Raummeter total under its own label")
+        other.Close()
+    End Sub
+
     Public Sub PolterModePrintsOnlyTheSelectedPiles()
         Dim form = Print("HL 101", Sub(f)
                                        Ctl(Of RadioButton)(f, "optPolter").Checked = True

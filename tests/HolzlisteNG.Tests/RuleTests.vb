@@ -34,6 +34,8 @@ Public Class RuleTests
               SqlFor("Provider=SQLOLEDB;""Data Source=srv,1433"";Initial Catalog=Holz;User ID=sa;Password = geheim ;Persist Security Info=True;Application Name=x").GetSqlconn())
         Equal("Data Source=srv;Trusted_Connection=Yes;MultipleActiveResultSets=True;Connection Timeout=0",
               SqlFor("Data Source=srv;Integrated Security=SSPI").GetSqlconn())
+        Equal("Data Source=srv;Initial Catalog=Holz;User ID=sa;Password=geheim;MultipleActiveResultSets=True;Connection Timeout=0",
+              SqlFor("Data Source=srv; Initial Catalog=Holz; User ID=sa; Password=geheim; Integrated Security=False").GetSqlconn(), "spaces after the semicolons, SQL login")
     End Sub
 
     Public Sub GetDBNameReadsTheCatalog()

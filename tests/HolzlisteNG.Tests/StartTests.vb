@@ -51,6 +51,21 @@ Public Class StartTests
         Ctl(Of RadioButton)(form, "optPolter").Checked = True
         Equal("P-101, P-102", Lots(form))
         form.Close()
+        ' A document's piles are those of its own logs: offer 21 holds only HL 101's logs on P-102.
+        Dim offer = Open(DemoLine(belegart:="ANGEBOT", id:="21"))
+        For Each item As ListViewItem In Ctl(Of ListView)(offer, "listView1").Items
+            item.Selected = item.Text.StartsWith("HL 101")
+        Next
+        Ctl(Of RadioButton)(offer, "optPolter").Checked = True
+        Equal("P-102", Lots(offer))
+        offer.Close()
+    End Sub
+
+    Public Sub AClosedConnectionIsOpenedAgain()
+        Dim db As New SQL
+        SetLine(FieldOf(db, "param"), DemoLine())
+        db.Instance().Close()
+        Equal(ConnectionState.Open, db.Instance().State)
     End Sub
 
     Public Sub ColumnClickSortsAndAgainTheOtherWayRound()
