@@ -115,7 +115,6 @@ Partial Public Class F_Start
 
         excel.Workbooks.add
 
-        Dim blatt As Object = excel.Workbooks
 
         ' Tabellenblatt auswählen
         Dim sheet As Object = excel.Sheets(1)

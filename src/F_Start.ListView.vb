@@ -1,5 +1,3 @@
-Imports DALDADEX.STS
-
 Partial Public Class F_Start
     Inherits System.Windows.Forms.Form
 

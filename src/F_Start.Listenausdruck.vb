@@ -9,7 +9,6 @@ Partial Public Class F_Start
         Dim cmd As New SqlCommand
         Dim id As String = param.ID_Beleg_Kopf
         Try
-            Dim fInfo As New IO.FileInfo(strTempPath + strFileName)
             Dim fStream As New IO.FileStream(strTempPath + strFileName, IO.FileMode.Open, IO.FileAccess.Read)
             ' The upper bound is Length - 1, so a file of n bytes gives an array of exactly n
             ' bytes.
@@ -40,7 +39,6 @@ Partial Public Class F_Start
         Dim cmd As New SqlCommand
         Dim id As String = param.ID_Beleg_Kopf
         Try
-            Dim fInfo As New IO.FileInfo(strTempPath + strFileName)
             Dim fStream As New IO.FileStream(strTempPath + strFileName, IO.FileMode.Open, IO.FileAccess.Read)
             Dim dataPDF(fStream.Length - 1) As Byte
             fStream.Read(dataPDF, 0, CInt(fStream.Length))

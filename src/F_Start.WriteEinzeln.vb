@@ -7,7 +7,8 @@ Partial Public Class F_Start
     ''' fields such as EinzSort, FEinzeln, strWhere, strFormat and the print flags.
     ''' </summary>
     Private Sub WriteEinzeln()
-        Dim ds1, ds2, ds3, ds4, ds5 As New DataSet
+        Dim ds1, ds2, ds3, ds4 As New DataSet
+
         Dim s, strSql, strSort As String
         Dim i, iCC, iOber, iOzweit As Integer
         Dim strPolt, strLos As String

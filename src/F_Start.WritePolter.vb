@@ -1,9 +1,7 @@
 Imports VB = Microsoft.VisualBasic
-Imports Microsoft.Office.Core
 Imports System.Drawing.Printing
 Imports Microsoft.Office.Interop
 Imports Microsoft.Office.Interop.Excel
-Imports Microsoft.Office.Interop.Word
 Imports System.Windows
 
 Partial Public Class F_Start
@@ -24,9 +22,6 @@ Partial Public Class F_Start
         Dim arrPKs(0) As String
         Dim KUB As Double
         Dim STK As Long
-        Dim VERTRAG As String
-        Dim LOS As String
-        Dim LAENGE As String
 
         'Polter-Informationen 
         'Löschung: AND HAB_KOPF.ID_T_KAT_MODUL not in(2) das Modul abrollware soll jetzt zugelassen sein
@@ -73,9 +68,7 @@ Partial Public Class F_Start
 
             KUB = dsSql.Tables(0).Rows(0).Item("KUB")
             STK = dsSql.Tables(0).Rows(0).Item("stk")
-            Dim POLTER As String = dsSql.Tables(0).Rows(0).Item("liste") & ""
-            LOS = dsSql.Tables(0).Rows(0).Item("LOS") & ""
-            LAENGE = dsSql.Tables(0).Rows(0).Item("LAENGE") & ""
+
             ' STY is labelled north and STX east. The decimal text is cut to 9 characters, so
             ' "48.1234567" becomes "48.123456".
             strCoord1 = IIf(dsSql.Tables(0).Rows(0).Item("COORDINATE2") & "" <> "", "Nord: " & VB.Left(dsSql.Tables(0).Rows(0).Item("COORDINATE2") & "", 9) & " ", "")

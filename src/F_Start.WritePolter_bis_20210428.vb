@@ -23,14 +23,7 @@ Partial Public Class F_Start
         Dim strZeile3 As String = ""
         Dim strZeile4 As String = ""
         Dim strZeile5 As String = ""
-        Dim strZeile6 As String = ""
-        Dim strZeile7 As String = ""
         Dim strFeldOhneNR As String = ""
-        Dim strVerschiebung As String = ""
-        Dim Verschiebung As String = ""
-        Dim LieferantenName As String = ""
-        Dim strFeld() As String
-        ReDim strFeld(0)
 
         strSQL = "SELECT ISNULL(SUM(HAB.KUBATUR),0) KUB, ISNULL(SUM(HAB.STK),0) STK, HAB_KOPF.NAME as LISTE, 
             CASE WHEN max(ISNULL(HAB_LOS_KOPF.LOSNR,'')) = min(ISNULL(HAB_LOS_KOPF.LOSNR,'')) then max(ISNULL(HAB_LOS_KOPF.LOSNR,'')) else  min(ISNULL(HAB_LOS_KOPF.LOSNR,'')) + '-' + max(ISNULL(HAB_LOS_KOPF.LOSNR,'')) end  AS LOS, 
@@ -57,10 +50,6 @@ Partial Public Class F_Start
             KUBATUR = sqlData.Tables(0).Rows(0).Item("KUB")
             Anzahl = sqlData.Tables(0).Rows(0).Item("stk")
 
-            LieferantenName = sqlData.Tables(0).Rows(0).Item("liste") & ""
-            strVerschiebung = sqlData.Tables(0).Rows(0).Item("LOS") & ""
-
-            Verschiebung = sqlData.Tables(0).Rows(0).Item("LAENGE") & ""
             strFeldOhneNR = sqlData.Tables(0).Rows(0).Item("NL_POLTER_ID") & ""
 
             strZeile1 = IIf(sqlData.Tables(0).Rows(0).Item("COORDINATE2") & "" <> "", "Nord: " & Strings.Left(sqlData.Tables(0).Rows(0).Item("COORDINATE2") & "", 9) & " ", "")
@@ -74,8 +63,6 @@ Partial Public Class F_Start
             strZeile3 = IIf(sqlData.Tables(0).Rows(0).Item("ABFUHR_LANG") & "" <> "", "Abfuhr: " & sqlData.Tables(0).Rows(0).Item("ABFUHR_LANG") & " ", "")
             strZeile4 = IIf(sqlData.Tables(0).Rows(0).Item("LAGERPLATZ") & "" <> "", "Lagerplatz: " & sqlData.Tables(0).Rows(0).Item("LAGERPLATZ") & " ", "")
             strZeile5 = IIf(sqlData.Tables(0).Rows(0).Item("BEMERKUNG") & "" <> "", "Bemerkung: " & sqlData.Tables(0).Rows(0).Item("BEMERKUNG") & "", "")
-            strZeile6 = ""
-            strZeile7 = ""
         End If
 
         If strFeldOhneNR <> "" Then
@@ -86,7 +73,8 @@ Partial Public Class F_Start
         objExcel.Range("A" & Trim(Str(Zeile))).Value = "PoltNr.:  " & strPolter & strFeldOhneNR & " ( " & Anzahl & " Stk " & KUBATUR & " Fm ) " & strZeile1 & strZeile2
         objExcel.Range("A" & Trim(Str(Zeile))).Font.Bold = True
         Zeile = Zeile + 1
-        strWert = strZeile3 & strZeile4 & strZeile5 & strZeile6 & strZeile7
+        strWert = strZeile3 & strZeile4 & strZeile5
+
         If strWert <> "" Then
             objExcel.Range("A" & Trim(Str(Zeile))).Value = strWert
             objExcel.Range("A" & Trim(Str(Zeile))).Font.Bold = True

@@ -1,4 +1,3 @@
-Imports HolzlisteNG.clsDim
 Imports Microsoft.Office.Interop
 
 Partial Public Class F_Start

@@ -1,7 +1,6 @@
 Partial Public Class F_Start
     Inherits System.Windows.Forms.Form
 
-    Private d As System.Windows.Forms.SortOrder
 
     ''' <summary>
     ''' Writes the subtotal rows due before dsrs_row, using the group keys held in ValHa, ValHs and

@@ -253,8 +253,8 @@ Partial Public Class F_Start
 	End Sub
 
 	Private Sub frmMain_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-		Dim ds As New DataSet
 		bIsStarting = True
+
 		Dim strFehler As String
 		Dim iCheck As Integer = param.CheckParameter()
 		If iCheck = 0 Then
