@@ -8,7 +8,6 @@ Partial Public Class F_Start
     ''' </summary>
     Private Sub WriteEinzeln()
         Dim ds1, ds2, ds3, ds4 As New DataSet
-
         Dim s, strSql, strSort As String
         Dim i, iCC, iOber, iOzweit As Integer
         Dim strPolt, strLos As String

@@ -68,7 +68,6 @@ Partial Public Class F_Start
 
             KUB = dsSql.Tables(0).Rows(0).Item("KUB")
             STK = dsSql.Tables(0).Rows(0).Item("stk")
-
             ' STY is labelled north and STX east. The decimal text is cut to 9 characters, so
             ' "48.1234567" becomes "48.123456".
             strCoord1 = IIf(dsSql.Tables(0).Rows(0).Item("COORDINATE2") & "" <> "", "Nord: " & VB.Left(dsSql.Tables(0).Rows(0).Item("COORDINATE2") & "", 9) & " ", "")

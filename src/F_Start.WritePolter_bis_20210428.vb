@@ -74,7 +74,6 @@ Partial Public Class F_Start
         objExcel.Range("A" & Trim(Str(Zeile))).Font.Bold = True
         Zeile = Zeile + 1
         strWert = strZeile3 & strZeile4 & strZeile5
-
         If strWert <> "" Then
             objExcel.Range("A" & Trim(Str(Zeile))).Value = strWert
             objExcel.Range("A" & Trim(Str(Zeile))).Font.Bold = True

@@ -254,7 +254,6 @@ Partial Public Class F_Start
 
 	Private Sub frmMain_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 		bIsStarting = True
-
 		Dim strFehler As String
 		Dim iCheck As Integer = param.CheckParameter()
 		If iCheck = 0 Then
