@@ -274,31 +274,31 @@ Partial Public Class F_Start
             ' Only one of these radio buttons is meant to be checked, and the last checked one in
             ' this order wins; if none is checked, EinzSort keeps its previous value.
             If RadWoEing.Checked = True Then 'Einzelsortierung
-                EinzSort = 1
+                EinzSort = SortWoEing
             End If
             If RadWoListeLosStm.Checked = True Then 'Einzelsortierung
-                EinzSort = 2
+                EinzSort = SortWoListeLosStm
             End If
             If RadListeLosWaldort.Checked = True Then 'Einzelsortierung
-                EinzSort = 3
+                EinzSort = SortListeLosWaldort
             End If
             If RadEing.Checked = True Then 'Einzelsortierung
-                EinzSort = 4
+                EinzSort = SortEing
             End If
             If RadSortiment.Checked = True Then 'Einzelsortierung
-                EinzSort = 5
+                EinzSort = SortSortiment
             End If
 
             If RadStammNummer.Checked = True Then 'Einzelsortierung
-                EinzSort = 6
+                EinzSort = SortStammNummer
             End If
 
             If RadLosPolterStammnummer.Checked = True Then 'Einzelsortierung
-                EinzSort = 7
+                EinzSort = SortLosPolterStammnummer
             End If
 
             If RadPolterLosStammnummer.Checked = True Then 'Einzelsortierung
-                EinzSort = 8
+                EinzSort = SortPolterLosStammnummer
             End If
 
             Select Case param.BELEGART()

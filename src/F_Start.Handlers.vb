@@ -38,7 +38,7 @@ Partial Public Class F_Start
     End Sub
 
     Private Sub btnParamInfo_Click(sender As Object, e As EventArgs) Handles btnParamInfo.Click
-        MsgBox("Parameter:" & Chr(13) & "DB: " & param.GetOriginalParam())
+        MsgBox("Parameter:" & vbCr & "DB: " & param.GetOriginalParam())
     End Sub
 
     Private Sub F_Start_Activated(sender As Object, e As EventArgs) Handles Me.Activated

@@ -164,14 +164,14 @@ Partial Public Class F_Start
         Next
 
         ' The later checks win. If no option is checked, EinzSort keeps its previous value.
-        If RadWoEing.Checked = True Then EinzSort = 1
-        If RadWoListeLosStm.Checked = True Then EinzSort = 2
-        If RadListeLosWaldort.Checked = True Then EinzSort = 3
-        If RadEing.Checked = True Then EinzSort = 4
-        If RadSortiment.Checked = True Then EinzSort = 5
-        If RadStammNummer.Checked = True Then EinzSort = 6
-        If RadLosPolterStammnummer.Checked Then EinzSort = 7
-        If RadPolterLosStammnummer.Checked Then EinzSort = 8
+        If RadWoEing.Checked = True Then EinzSort = SortWoEing
+        If RadWoListeLosStm.Checked = True Then EinzSort = SortWoListeLosStm
+        If RadListeLosWaldort.Checked = True Then EinzSort = SortListeLosWaldort
+        If RadEing.Checked = True Then EinzSort = SortEing
+        If RadSortiment.Checked = True Then EinzSort = SortSortiment
+        If RadStammNummer.Checked = True Then EinzSort = SortStammNummer
+        If RadLosPolterStammnummer.Checked Then EinzSort = SortLosPolterStammnummer
+        If RadPolterLosStammnummer.Checked Then EinzSort = SortPolterLosStammnummer
 
         strSQLAdd = "HAB_KOPF.ID = " & SqlText(strID_HAB_KOPF) & ""
         LosStr = ""

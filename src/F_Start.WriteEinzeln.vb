@@ -29,24 +29,24 @@ Partial Public Class F_Start
         ' Any EinzSort value other than 1 to 8 leaves strSort empty. The query then has no ORDER
         ' BY, and row order, grouping and header breaks depend on the database.
         Select Case EinzSort
-            Case 1
+            Case SortWoEing
                 strSort = "ORDER BY  HAB_KOPF.NAME, HAB.ID_T_WALDORT, HAB.ID, POLTER.NUMMER"
-            Case 2
+            Case SortWoListeLosStm
                 strSort = "ORDER BY HAB_KOPF.NAME, HAB.ID_T_WALDORT, HAB_LOS_KOPF.LOSNR, HAB.NUMMER, " _
                           & "HAB.ID, POLTER.NUMMER"
-            Case 3
+            Case SortListeLosWaldort
                 strSort = "ORDER BY HAB_KOPF.NAME, HAB_LOS_KOPF.LOSNR, HAB.ID_T_WALDORT, HAB.NUMMER, HAB.ID, " _
                           & "POLTER.NUMMER "
-            Case 4
+            Case SortEing
                 strSort = "ORDER BY HAB_KOPF.NAME, HAB.ID, POLTER.NUMMER "
-            Case 5
+            Case SortSortiment
                 strSort = "ORDER BY HAB_KOPF.NAME, HAB.ID_T_HABART, HAB_LOS_KOPF.LOSNR, HAB.NUMMER, HAB.ID, " _
                           & "POLTER.NUMMER"
-            Case 6
+            Case SortStammNummer
                 strSort = "ORDER BY HAB_KOPF.NAME, HAB.NUMMER, HAB.ID, POLTER.NUMMER"
-            Case 7
+            Case SortLosPolterStammnummer
                 strSort = "ORDER BY HAB_LOS_KOPF.LOSNR, POLTER.NUMMER, T_ERFASSUNGSART.LDNR, HAB.NUMMER, HAB.ID"
-            Case 8
+            Case SortPolterLosStammnummer
                 strSort = "ORDER BY  POLTER.NUMMER, HAB_LOS_KOPF.LOSNR, T_ERFASSUNGSART.LDNR, HAB.NUMMER, HAB.ID"
                 '9.9.2010 Sortierung nach Polternummer, los
         End Select

@@ -30,7 +30,7 @@ Public Class SQL
         Dim s_Connection As String = ""
 
         ' remove " from connection string
-        ConnParam = ConnParam.Replace(Chr(34), "")
+        ConnParam = ConnParam.Replace(ControlChars.Quote, "")
 
         ' Values containing ";" are split apart here.
         Dim arrConnParam() = Split(ConnParam, ";")
