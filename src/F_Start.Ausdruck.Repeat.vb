@@ -186,19 +186,19 @@ Partial Public Class F_Start
         LoadLos()
     End Sub
 
-    Private Sub Label2_Click(sender As Object, e As EventArgs) Handles lblEinstellungen.Click
+    Private Sub lblEinstellungen_Click(sender As Object, e As EventArgs) Handles lblEinstellungen.Click
 
     End Sub
 
-    Private Sub Label3_Click(sender As Object, e As EventArgs) Handles lblSortiertNach.Click
+    Private Sub lblSortiertNach_Click(sender As Object, e As EventArgs) Handles lblSortiertNach.Click
 
     End Sub
 
-    Private Sub RadioButton1_CheckedChanged(sender As Object, e As EventArgs) Handles RadWoEing.CheckedChanged
+    Private Sub RadWoEing_CheckedChanged(sender As Object, e As EventArgs) Handles RadWoEing.CheckedChanged
 
     End Sub
 
-    Private Sub RadioButton2_CheckedChanged(sender As Object, e As EventArgs) Handles RadWoListeLosStm.CheckedChanged
+    Private Sub RadWoListeLosStm_CheckedChanged(sender As Object, e As EventArgs) Handles RadWoListeLosStm.CheckedChanged
 
     End Sub
 
@@ -326,8 +326,8 @@ Partial Public Class F_Start
 
                 ' Builds a quoted, comma-separated lot list for an IN clause. For example, lots A
                 ' and O'B give 'A','O''B'.
-                For j = 1 To lblLos.Items.Count
-                    LosStr = LosStr & "'" & lblLos.Items(j - 1).ToString.Replace("'", "''") & "',"
+                For j = 1 To lstLos.Items.Count
+                    LosStr = LosStr & "'" & lstLos.Items(j - 1).ToString.Replace("'", "''") & "',"
                     AnzLose = AnzLose + 1
                 Next
 

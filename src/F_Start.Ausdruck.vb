@@ -7,8 +7,8 @@ Partial Public Class F_Start
 
     Private Function LoadWfpIni(ByVal IniCode As String, ByVal strIniPath As String) As String
 
-        Dim Buffer As String
-        Dim TempStr As String
+        Dim strValue As String
+        Dim strResult As String
         Dim Mark As Integer
         Dim Found As Boolean
         Dim strFullPath As String
@@ -20,8 +20,8 @@ Partial Public Class F_Start
         End If
         Found = False
 
-        Buffer = ""
-        TempStr = ""
+        strValue = ""
+        strResult = ""
         IniCode = UCase(Trim(IniCode))
 
         ' Every line is read and the last matching key wins, because the loop never stops at the
@@ -34,9 +34,9 @@ Partial Public Class F_Start
             If Mark > 1 Then
                 Dim parsed_key As String
                 parsed_key = Trim(UCase(Strings.Left(strLine, Mark - 1)))
-                Buffer = Trim(Strings.Right(strLine, Len(strLine) - Mark))
+                strValue = Trim(Strings.Right(strLine, Len(strLine) - Mark))
                 If parsed_key = IniCode Then
-                    TempStr = Trim(Buffer)
+                    strResult = Trim(strValue)
                     Found = True
                 End If
             End If
@@ -44,10 +44,10 @@ Partial Public Class F_Start
 
         ' A missing key returns an empty string, not Nothing.
         If Not Found Then
-            TempStr = ""
+            strResult = ""
         End If
 
-        Return TempStr
+        Return strResult
     End Function
 
     Private Function GetTemplatesPath() As String
@@ -183,19 +183,19 @@ Partial Public Class F_Start
         LoadLos()
     End Sub
 
-    Private Sub Label2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lblEinstellungen.Click
+    Private Sub lblEinstellungen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lblEinstellungen.Click
 
     End Sub
 
-    Private Sub Label3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lblSortiertNach.Click
+    Private Sub lblSortiertNach_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lblSortiertNach.Click
 
     End Sub
 
-    Private Sub RadioButton1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadWoEing.CheckedChanged
+    Private Sub RadWoEing_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadWoEing.CheckedChanged
 
     End Sub
 
-    Private Sub RadioButton2_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadWoListeLosStm.CheckedChanged
+    Private Sub RadWoListeLosStm_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadWoListeLosStm.CheckedChanged
 
     End Sub
 
@@ -335,8 +335,8 @@ Partial Public Class F_Start
                 AnzLose = 0
                 ' Builds a quoted, comma-separated lot list, e.g. lots A and B'1 give 'A','B''1';
                 ' with no lots the string stays empty.
-                For i2 = 1 To lblLos.Items.Count
-                    LosStr = LosStr & "'" & lblLos.Items(i2 - 1).ToString.Replace("'", "''") & "',"
+                For i2 = 1 To lstLos.Items.Count
+                    LosStr = LosStr & "'" & lstLos.Items(i2 - 1).ToString.Replace("'", "''") & "',"
                     AnzLose = AnzLose + 1
                 Next
                 If Len(LosStr) > 0 And Strings.Right(LosStr, 1) = "," Then

@@ -11,8 +11,8 @@ Partial Class F_Start
         Me.lbStatus = New System.Windows.Forms.Label
         Me.btnSchliessen = New System.Windows.Forms.Button
         Me.btnAusdruck = New System.Windows.Forms.Button
-        Me.flbVorlagen = New System.Windows.Forms.OpenFileDialog
-        Me.lblLos = New System.Windows.Forms.ListBox
+        Me.ofdVorlagen = New System.Windows.Forms.OpenFileDialog
+        Me.lstLos = New System.Windows.Forms.ListBox
         Me.Panel1 = New System.Windows.Forms.Panel
         Me.optPolter = New System.Windows.Forms.RadioButton
         Me.optLos = New System.Windows.Forms.RadioButton
@@ -92,19 +92,19 @@ Partial Class F_Start
         Me.btnAusdruck.Text = "Ausdruck"
         Me.btnAusdruck.UseVisualStyleBackColor = True
         '
-        'flbVorlagen
+        'ofdVorlagen
         '
-        Me.flbVorlagen.FileName = "Vorlagen"
+        Me.ofdVorlagen.FileName = "Vorlagen"
         '
-        'lblLos
+        'lstLos
         '
-        Me.lblLos.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.lblLos.FormattingEnabled = True
-        Me.lblLos.Location = New System.Drawing.Point(425, 422)
-        Me.lblLos.Name = "lblLos"
-        Me.lblLos.SelectionMode = System.Windows.Forms.SelectionMode.MultiExtended
-        Me.lblLos.Size = New System.Drawing.Size(111, 134)
-        Me.lblLos.TabIndex = 24
+        Me.lstLos.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.lstLos.FormattingEnabled = True
+        Me.lstLos.Location = New System.Drawing.Point(425, 422)
+        Me.lstLos.Name = "lstLos"
+        Me.lstLos.SelectionMode = System.Windows.Forms.SelectionMode.MultiExtended
+        Me.lstLos.Size = New System.Drawing.Size(111, 134)
+        Me.lstLos.TabIndex = 24
         '
         'Panel1
         '
@@ -408,7 +408,7 @@ Partial Class F_Start
         Me.Controls.Add(Me.Panel3)
         Me.Controls.Add(Me.Panel2)
         Me.Controls.Add(Me.Panel1)
-        Me.Controls.Add(Me.lblLos)
+        Me.Controls.Add(Me.lstLos)
         Me.Controls.Add(Me.btnAusdruck)
         Me.Controls.Add(Me.btnSchliessen)
         Me.Controls.Add(Me.lbStatus)

@@ -122,7 +122,7 @@ Partial Public Class F_Start
     Public Function GetAccessLevel(ByVal ID_AL As String) As String
         Dim sqltext As String
         Dim DS As DataSet
-        Dim LanguageUsers As String = ""
+        Dim AccessLevels As String = ""
         Dim aclId As Long
 
         If ID_AL <> "" And ID_AL <> "0" Then
@@ -136,22 +136,22 @@ Partial Public Class F_Start
             sqltext = "declare @acl as int = " & aclId.ToString() & vbNewLine &
             "select ID from acl where ISNULL(ID_ACL_4,0) = @acl OR ISNULL(ID_ACL_3,0) = @acl OR ISNULL(ID_ACL_2,0) = @acl OR ISNULL(ID_ACL_1,0) = @acl OR ISNULL(ID_ACL_0,0) = @acl"
             DS = sql.Execute(sqltext)
-            LanguageUsers = ""
+            AccessLevels = ""
             If DS.Tables.Count > 0 Then
                 For Each row2 As DataRow In DS.Tables(0).Rows
-                    LanguageUsers = LanguageUsers & row2(0).ToString() & ","
+                    AccessLevels = AccessLevels & row2(0).ToString() & ","
                 Next
             End If
 
             ' Removes the trailing comma. When nothing matched the string stays "".
-            If Len(LanguageUsers) >= 2 Then
-                LanguageUsers = Microsoft.VisualBasic.Left(LanguageUsers, Len(LanguageUsers) - 1)
+            If Len(AccessLevels) >= 2 Then
+                AccessLevels = Microsoft.VisualBasic.Left(AccessLevels, Len(AccessLevels) - 1)
             End If
         Else
             ' "" and "0" are returned unchanged without a query.
-            LanguageUsers = ID_AL
+            AccessLevels = ID_AL
         End If
-        Return LanguageUsers
+        Return AccessLevels
     End Function
 
     Public Function GetLanguageUsers(ByVal ID_USERS As String) As String

@@ -44,17 +44,17 @@ Partial Public Class F_Start
         End Select
 
         If bStart Then
-            flbVorlagen.InitialDirectory = GetTemplatesPath()
+            ofdVorlagen.InitialDirectory = GetTemplatesPath()
             ' FileName serves both as the search pattern for counting templates and as the
             ' dialog's preset.
-            flbVorlagen.FileName = lFilter
-            flbVorlagen.Filter = "Excel Vorlagen mit Makro (*.xlt;*.xltm)|*.XLT;*.XLTM"
-            flbVorlagen.RestoreDirectory = True
-            Dim lVorlagen As Integer = Directory.GetFiles(flbVorlagen.InitialDirectory, flbVorlagen.FileName).Count
+            ofdVorlagen.FileName = lFilter
+            ofdVorlagen.Filter = "Excel Vorlagen mit Makro (*.xlt;*.xltm)|*.XLT;*.XLTM"
+            ofdVorlagen.RestoreDirectory = True
+            Dim lVorlagen As Integer = Directory.GetFiles(ofdVorlagen.InitialDirectory, ofdVorlagen.FileName).Count
             ' Several matches let the user choose. If the dialog is cancelled, the form closes.
             If lVorlagen > 1 Then
-                If flbVorlagen.ShowDialog = DialogResult.OK Then
-                    strVorlage = flbVorlagen.FileName
+                If ofdVorlagen.ShowDialog = DialogResult.OK Then
+                    strVorlage = ofdVorlagen.FileName
                 Else
                     Me.Close()
                     Exit Sub
@@ -62,7 +62,7 @@ Partial Public Class F_Start
             Else
                 ' First throws when nothing matches, which closes the form.
                 Try
-                    strVorlage = Directory.GetFiles(flbVorlagen.InitialDirectory, flbVorlagen.FileName).First
+                    strVorlage = Directory.GetFiles(ofdVorlagen.InitialDirectory, ofdVorlagen.FileName).First
                 Catch ex As Exception
                     MessageBox.Show(LoadString(2009) & " " & LoadString(1110),
                                     "WinforstProNG", MessageBoxButtons.OK, MessageBoxIcon.Error)

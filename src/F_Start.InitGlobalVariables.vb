@@ -7,14 +7,14 @@ Partial Public Class F_Start
     Inherits System.Windows.Forms.Form
 
     Private Sub InitGlobalVariables()
-        Dim strTemp As String
+        Dim strVorlagenFilter As String
         Dim intZaehler As Integer
         Dim intMaxZeilen As Integer
         Dim blnOK As Boolean
         Dim objExcelErr As Exception
         Dim objExcelErr1 As Exception
 
-        strTemp = ""
+        strVorlagenFilter = ""
         intMaxZeilen = 200
 
         blnOK = False
@@ -34,26 +34,26 @@ Partial Public Class F_Start
 
         Select Case UCase(param.BELEGART)
             Case "", "HAB"
-                strTemp = "Holzliste*"
+                strVorlagenFilter = "Holzliste*"
 
             Case "RECHNUNG", "ANGEBOT", "BEREITSTELLUNG", "BEREITSTELLUNG_HINTERGRUND", "POLTER"
-                strTemp = "Lieferschein*"
+                strVorlagenFilter = "Lieferschein*"
 
 
         End Select
 
         If blnOK = True Then
 
-            flbVorlagen.InitialDirectory = GetTemplatesPath()
-            flbVorlagen.FileName = strTemp
-            flbVorlagen.Filter = "Excel Vorlagen mit Makro (*.xlt;*.xltm)|*.XLT;*.XLTM"
-            flbVorlagen.RestoreDirectory = True
+            ofdVorlagen.InitialDirectory = GetTemplatesPath()
+            ofdVorlagen.FileName = strVorlagenFilter
+            ofdVorlagen.Filter = "Excel Vorlagen mit Makro (*.xlt;*.xltm)|*.XLT;*.XLTM"
+            ofdVorlagen.RestoreDirectory = True
 
             ' More than one matching template lets the user choose; a single match is taken
             ' directly.
-            If Directory.GetFiles(flbVorlagen.InitialDirectory, flbVorlagen.FileName).Count > 1 Then
-                If flbVorlagen.ShowDialog() = DialogResult.OK Then
-                    strVorlage = flbVorlagen.FileName
+            If Directory.GetFiles(ofdVorlagen.InitialDirectory, ofdVorlagen.FileName).Count > 1 Then
+                If ofdVorlagen.ShowDialog() = DialogResult.OK Then
+                    strVorlage = ofdVorlagen.FileName
                 Else
                     ' Without a chosen template the form closes, as when none matches.
                     Me.Close()
@@ -63,7 +63,7 @@ Partial Public Class F_Start
                 Try
                     ' First throws when no template matches, so the form shows an error and
                     ' closes.
-                    strVorlage = Directory.GetFiles(flbVorlagen.InitialDirectory, flbVorlagen.FileName).First
+                    strVorlage = Directory.GetFiles(ofdVorlagen.InitialDirectory, ofdVorlagen.FileName).First
                 Catch ex As Exception
                     MessageBox.Show(LoadString(2009) & " " & LoadString(1110), "WinforstProNG", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Me.Close()

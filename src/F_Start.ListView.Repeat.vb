@@ -245,7 +245,7 @@ Partial Public Class F_Start
         Dim strID As String = param.ID_Beleg_Kopf()
         Dim strValue As String
 
-        lblLos.Items.Clear()
+        lstLos.Items.Clear()
 
         strValue = ""
         ' Den selektierten Eintrag auswerten
@@ -310,7 +310,7 @@ Partial Public Class F_Start
 
             If daten IsNot Nothing AndAlso daten.Tables.Count > 0 Then
                 For Each rows As DataRow In daten.Tables.Item(0).Rows
-                    lblLos.Items.Add(rows(0).ToString)
+                    lstLos.Items.Add(rows(0).ToString)
                 Next
 
                 SpaltenbreiteSetzen()

@@ -11,7 +11,7 @@ Partial Public Class F_Start
         Dim ds As New DataSet   ' DataSet mit unbekannter Größe
         Dim strSQL As String = ""
         Dim ACL As String = param.AccessLevel
-        Dim ID_HAB_KOPF As String = param.ID_Beleg_Kopf
+        Dim idKopf As String = param.ID_Beleg_Kopf
         Dim BELEGART As String = param.BELEGART
         Dim i As Integer = 0
 
@@ -43,7 +43,7 @@ Partial Public Class F_Start
                         IIf(BELEGART = "HAB", " 1 = 1 ", " CONVERT(date,ISNULL(HAB_KOPF.DATUM_HAB, DATEADD(dd,-1,GETDATE())),104) between CONVERT(date,'" & dtVon.Text & "',104) and CONVERT(date,'" & dtBis.Text & "',104) ") _
                         & vbCr & IIf(Me.cmbListenart.Text <> "", " AND T_HABART.LANG = '" & Me.cmbListenart.Text.Replace("'", "''") & "' ", "") & vbCr &
                         IIf(ACL <> "", " AND HAB_KOPF.ID_ACL IN (" & ACL & ") ", "") & vbCr &
-                        IIf(ID_HAB_KOPF <> "", " AND HAB_KOPF.ID = (" & ID_HAB_KOPF & ") ", "") & vbCr &
+                        IIf(idKopf <> "", " AND HAB_KOPF.ID = (" & idKopf & ") ", "") & vbCr &
                         " Group By HAB_KOPF.ID, HAB_KOPF.NAME, HAB_KOPF.DATUM_HAB " & vbCr &
                         " ORDER  BY HAB_KOPF.NAME desc "
                 Case "RECHNUNG"
@@ -60,7 +60,7 @@ Partial Public Class F_Start
                         "inner Join HAB On HAB.ID_HAB_KOPF = HAB_KOPF.ID " & vbCr &
                         " left Join T_HABART On T_HABART.ID = HAB.ID_T_HABART " & vbCr &
                         " inner join RECH_HOLZ_HAB On HAB.ID = RECH_HOLZ_HAB.ID_HAB " & vbCr &
-                        " WHERE RECH_HOLZ_HAB.ID_RECH_KOPF = " & ID_HAB_KOPF & vbCr &
+                        " WHERE RECH_HOLZ_HAB.ID_RECH_KOPF = " & idKopf & vbCr &
                         " Group By HAB_KOPF.ID, HAB_KOPF.NAME, HAB_KOPF.DATUM_HAB " & vbCr &
                         " ORDER  BY HAB_KOPF.NAME desc "
                 Case "BEREITSTELLUNG", "BEREITSTELLUNG_HINTERGRUND"
@@ -78,7 +78,7 @@ Partial Public Class F_Start
                         " left Join T_HABART On T_HABART.ID = HAB.ID_T_HABART " & vbCr &
                         " inner join BM_HAB On HAB.ID = BM_HAB.ID_HAB " & vbCr &
                         " inner join BM_KOPF On BM_KOPF.ID = BM_HAB.ID_BM_KOPF " & vbCr &
-                        " WHERE BM_KOPF.ID = " & ID_HAB_KOPF & vbCr &
+                        " WHERE BM_KOPF.ID = " & idKopf & vbCr &
                         " Group By HAB_KOPF.ID, HAB_KOPF.NAME, HAB_KOPF.DATUM_HAB " & vbCr &
                         " ORDER  BY HAB_KOPF.NAME desc "
                 Case "ANGEBOT"
@@ -95,7 +95,7 @@ Partial Public Class F_Start
                         "inner Join HAB On HAB.ID_HAB_KOPF = HAB_KOPF.ID " & vbCr &
                         " left Join T_HABART On T_HABART.ID = HAB.ID_T_HABART " & vbCr &
                         " inner join ANGEBOT_HOLZ_HAB On HAB.ID = ANGEBOT_HOLZ_HAB.ID_HAB " & vbCr &
-                        " WHERE ANGEBOT_HOLZ_HAB.ID_ANGEBOT_KOPF = " & ID_HAB_KOPF & vbCr &
+                        " WHERE ANGEBOT_HOLZ_HAB.ID_ANGEBOT_KOPF = " & idKopf & vbCr &
                         " Group By HAB_KOPF.ID, HAB_KOPF.NAME, HAB_KOPF.DATUM_HAB " & vbCr &
                         " ORDER  BY HAB_KOPF.NAME desc "
                 Case "POLTER"
@@ -112,7 +112,7 @@ Partial Public Class F_Start
                         "inner Join HAB On HAB.ID_HAB_KOPF = HAB_KOPF.ID " & vbCr &
                         " left Join T_HABART On T_HABART.ID = HAB.ID_T_HABART " & vbCr &
                         " inner join POLTER On HAB.ID_POLTER = POLTER.ID " & vbCr &
-                        " WHERE POLTER.ID = " & ID_HAB_KOPF & vbCr &
+                        " WHERE POLTER.ID = " & idKopf & vbCr &
                         " Group By HAB_KOPF.ID, HAB_KOPF.NAME, HAB_KOPF.DATUM_HAB " & vbCr &
                         " ORDER  BY HAB_KOPF.NAME desc "
             End Select
@@ -226,7 +226,7 @@ Partial Public Class F_Start
 
         Dim ds As New DataSet   ' DataSet mit unbekannter Größe
         Dim strSQL As String
-        Dim strItem As String = ""
+        Dim strErsteListenart As String = ""
 
         'Jetzt gehts los:
 
@@ -243,13 +243,13 @@ Partial Public Class F_Start
 
             For Each relRow As DataRow In ds.Tables(0).Rows
                 cmbListenart.Items.Add(relRow.Item(0).ToString)
-                strItem = IIf(strItem = "", relRow.Item(0).ToString, strItem)
+                strErsteListenart = IIf(strErsteListenart = "", relRow.Item(0).ToString, strErsteListenart)
             Next
         Else
             MessageBox.Show(LoadString(2009) & " " & LoadString(431), "WinforstProNG", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End If
 
-        cmbListenart.Text = strItem
+        cmbListenart.Text = strErsteListenart
 
 
     End Sub
@@ -263,12 +263,12 @@ Partial Public Class F_Start
         Dim ds As New DataSet
         Dim i As Integer
         Dim strKopfID As String
-        Dim strWhere As String = ""
-        Dim ID_RECH_KOPF As String = param.ID_Beleg_Kopf
+        Dim strLosWhere As String = ""
+        Dim idKopf As String = param.ID_Beleg_Kopf
         ' The piles of a document are only those of its own logs.
         Dim strBelegFilter As String = ""
 
-        lblLos.Items.Clear()
+        lstLos.Items.Clear()
 
         'ID HAB Kopf ermitteln
         strKopfID = ""
@@ -284,28 +284,28 @@ Partial Public Class F_Start
 
                 strJoin = " left join t_habart on t_habart.id = hab.id_t_habart "
                 If cmbListenart.Text <> "" Then
-                    strWhere = " HAB_KOPF.ID = " & Trim(strKopfID) & " AND t_habart.Lang = '" & cmbListenart.Text.Replace("'", "''") & "' "
+                    strLosWhere = " HAB_KOPF.ID = " & Trim(strKopfID) & " AND t_habart.Lang = '" & cmbListenart.Text.Replace("'", "''") & "' "
                 Else
-                    strWhere = " HAB_KOPF.ID = " & Trim(strKopfID) & " "
+                    strLosWhere = " HAB_KOPF.ID = " & Trim(strKopfID) & " "
                 End If
 
             Case "RECHNUNG"
                 strJoin = " INNER JOIN RECH_HOLZ_HAB on HAB.ID = RECH_HOLZ_HAB.ID_HAB "
-                strWhere = " RECH_HOLZ_HAB.ID_RECH_KOPF = " & ID_RECH_KOPF & " AND HAB_KOPF.ID = " & Trim(strKopfID) & " "
+                strLosWhere = " RECH_HOLZ_HAB.ID_RECH_KOPF = " & idKopf & " AND HAB_KOPF.ID = " & Trim(strKopfID) & " "
 
             Case "ANGEBOT"
                 strJoin = " INNER JOIN ANGEBOT_HOLZ_HAB on HAB.ID = ANGEBOT_HOLZ_HAB.ID_HAB "
-                strWhere = " ANGEBOT_HOLZ_HAB.ID_ANGEBOT_KOPF = " & ID_RECH_KOPF & " AND HAB_KOPF.ID = " & Trim(strKopfID) & " "
+                strLosWhere = " ANGEBOT_HOLZ_HAB.ID_ANGEBOT_KOPF = " & idKopf & " AND HAB_KOPF.ID = " & Trim(strKopfID) & " "
 
             Case "BEREITSTELLUNG", "BEREITSTELLUNG_HINTERGRUND"
                 strJoin = " INNER JOIN BM_HAB on HAB.ID = BM_HAB.ID_HAB "
-                strWhere = " BM_HAB.ID_BM_KOPF = " & ID_RECH_KOPF & " AND HAB_KOPF.ID = " & Trim(strKopfID) & " "
+                strLosWhere = " BM_HAB.ID_BM_KOPF = " & idKopf & " AND HAB_KOPF.ID = " & Trim(strKopfID) & " "
 
             Case "POLTER"
                 strJoin = " INNER JOIN POLTER P ON P.ID = HAB.ID_POLTER"
-                strWhere = " P.ID = " & ID_RECH_KOPF & " AND HAB_KOPF.ID = " & Trim(strKopfID) & " "
+                strLosWhere = " P.ID = " & idKopf & " AND HAB_KOPF.ID = " & Trim(strKopfID) & " "
         End Select
-        If strWhere <> "" And param.BELEGART <> "" And param.BELEGART <> "HAB" Then strBelegFilter = strJoin & " where " & strWhere
+        If strLosWhere <> "" And param.BELEGART <> "" And param.BELEGART <> "HAB" Then strBelegFilter = strJoin & " where " & strLosWhere
 
 
         If optLos.Checked = True Then
@@ -315,7 +315,7 @@ Partial Public Class F_Start
                         "                        from HAB_LOS_KOPF inner join HAB On HAB.ID_LOS_KOPF = HAB_LOS_KOPF.ID " & vbCrLf &
                         "                        inner join HAB_KOPF On HAB_KOPF.ID = HAB.ID_HAB_KOPF " & vbCrLf &
                         "                        " & strJoin & vbCrLf &
-                        "                        where " & strWhere & vbCrLf &
+                        "                        where " & strLosWhere & vbCrLf &
                         "                    ORDER BY LOSNR"
             End If
         Else
@@ -346,7 +346,7 @@ Partial Public Class F_Start
 
             If Not ds Is Nothing AndAlso ds.Tables.Count > 0 Then
                 For Each relRow As DataRow In ds.Tables(0).Rows
-                    lblLos.Items.Add(relRow.Item(0).ToString)
+                    lstLos.Items.Add(relRow.Item(0).ToString)
                 Next
                 SpaltenbreiteSetzen()
             Else

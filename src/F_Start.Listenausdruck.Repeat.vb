@@ -167,9 +167,9 @@ Partial Public Class F_Start
             '*** nach Los selektieren ***
             'Losnummern fuer Liste aufbauen
             AnzLose = 0
-            For i = 1 To lblLos.SelectedItems.Count
-                If lblLos.SelectedItems(i - 1).ToString <> "" Then
-                    LosStr = LosStr & "'" & lblLos.SelectedItems(i - 1).ToString.Replace("'", "''") & "',"
+            For i = 1 To lstLos.SelectedItems.Count
+                If lstLos.SelectedItems(i - 1).ToString <> "" Then
+                    LosStr = LosStr & "'" & lstLos.SelectedItems(i - 1).ToString.Replace("'", "''") & "',"
                     AnzLose = AnzLose + 1
                 End If
             Next
@@ -180,8 +180,8 @@ Partial Public Class F_Start
             If Len(LosStr) = 0 Then
                 LosStr = ""
                 AnzLose = 0
-                For i = 1 To lblLos.Items.Count
-                    LosStr = LosStr & "'" & lblLos.Items(i - 1).ToString.Replace("'", "''") & "',"
+                For i = 1 To lstLos.Items.Count
+                    LosStr = LosStr & "'" & lstLos.Items(i - 1).ToString.Replace("'", "''") & "',"
                     AnzLose = AnzLose + 1
                 Next
                 If Len(LosStr) > 0 And Strings.Right(LosStr, 1) = "," Then LosStr = Strings.Left(LosStr, Len(LosStr) - 1)
@@ -194,9 +194,9 @@ Partial Public Class F_Start
             'Polternummer für Liste aufbauen
             'Losnummern konstruieren
             AnzLose = 0
-            For i = 1 To lblLos.SelectedItems.Count
-                If lblLos.SelectedItems(i - 1).ToString <> "" Then
-                    LosStr = LosStr & "'" & lblLos.SelectedItems(i - 1).ToString.Replace("'", "''") & "',"
+            For i = 1 To lstLos.SelectedItems.Count
+                If lstLos.SelectedItems(i - 1).ToString <> "" Then
+                    LosStr = LosStr & "'" & lstLos.SelectedItems(i - 1).ToString.Replace("'", "''") & "',"
                     AnzLose = AnzLose + 1
                 End If
             Next
@@ -210,8 +210,8 @@ Partial Public Class F_Start
             Else
                 LosStr = ""
                 AnzLose = 0
-                For i = 1 To lblLos.Items.Count
-                    LosStr = LosStr & "'" & lblLos.Items(i - 1).ToString.Replace("'", "''") & "',"
+                For i = 1 To lstLos.Items.Count
+                    LosStr = LosStr & "'" & lstLos.Items(i - 1).ToString.Replace("'", "''") & "',"
                     AnzLose = AnzLose + 1
                 Next
 

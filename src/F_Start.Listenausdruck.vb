@@ -12,8 +12,8 @@ Partial Public Class F_Start
             Dim fStream As New IO.FileStream(strTempPath + strFileName, IO.FileMode.Open, IO.FileAccess.Read)
             ' The upper bound is Length - 1, so a file of n bytes gives an array of exactly n
             ' bytes.
-            Dim dataPDF(fStream.Length - 1) As Byte
-            fStream.Read(dataPDF, 0, CInt(fStream.Length))
+            Dim dataXLSX(fStream.Length - 1) As Byte
+            fStream.Read(dataXLSX, 0, CInt(fStream.Length))
             fStream.Close()
 
             ' The insert creates a placeholder row with DOKUMENT 'xlsx', which LIKE '%xlsx'
@@ -26,7 +26,7 @@ Partial Public Class F_Start
             cmd.Parameters.Add(New SqlParameter("@ID", id))
             cmd.Parameters.Add(New SqlParameter("@ID_USER", param.ID_USER))
             cmd.Parameters.Add(New SqlParameter("@FileName", strFileName))
-            cmd.Parameters.Add(New SqlParameter("@dataPDF", dataPDF))
+            cmd.Parameters.Add(New SqlParameter("@dataPDF", dataXLSX))
 
             sql.ExecuteCommand(cmd)
         Catch ex As Exception
@@ -40,8 +40,8 @@ Partial Public Class F_Start
         Dim id As String = param.ID_Beleg_Kopf
         Try
             Dim fStream As New IO.FileStream(strTempPath + strFileName, IO.FileMode.Open, IO.FileAccess.Read)
-            Dim dataPDF(fStream.Length - 1) As Byte
-            fStream.Read(dataPDF, 0, CInt(fStream.Length))
+            Dim dataXLSX(fStream.Length - 1) As Byte
+            fStream.Read(dataXLSX, 0, CInt(fStream.Length))
             fStream.Close()
 
             ' This uses the same insert-then-update pattern as the BM_KOPF_ANHANGE case, keyed on
@@ -52,7 +52,7 @@ Partial Public Class F_Start
             cmd.CommandText = strSql
             cmd.Parameters.Add(New SqlParameter("@ID", id))
             cmd.Parameters.Add(New SqlParameter("@FileName", strFileName))
-            cmd.Parameters.Add(New SqlParameter("@dataPDF", dataPDF))
+            cmd.Parameters.Add(New SqlParameter("@dataPDF", dataXLSX))
 
             sql.ExecuteCommand(cmd)
         Catch ex As Exception
@@ -74,7 +74,7 @@ Partial Public Class F_Start
             Dim fStream As New IO.FileStream(strTempPath + strFileName, IO.FileMode.Open, IO.FileAccess.Read)
             Dim br As New IO.BinaryReader(fStream)
             Dim dataPDF() As Byte = br.ReadBytes(numBytes)
-            Dim i As Boolean = False
+            Dim WriteToFileSystem As Boolean = False
             br.Close()
             fStream.Close()
 
@@ -89,7 +89,7 @@ Partial Public Class F_Start
                 ' If there is no option row, pfad stays Nothing. VB compares Nothing equal to "",
                 ' so the PDF then goes into the database.
                 If pfad <> "" Then
-                    i = True
+                    WriteToFileSystem = True
 
                     ' A path without a trailing backslash gets one, so "D:\Docs" and "D:\Docs\"
                     ' both become "D:\Docs\" before the file part is appended.
@@ -110,7 +110,7 @@ Partial Public Class F_Start
                 End If
             End If
 
-            If i = True Then
+            If WriteToFileSystem = True Then
                 IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(pfad))
                 IO.File.WriteAllBytes(pfad, dataPDF)
 
@@ -179,9 +179,9 @@ Partial Public Class F_Start
         ' In this branch the lot list stays in LosStr and is not added to strSQLAdd.
         If optLos.Checked Then
             AnzLose = 0
-            For i = 1 To lblLos.SelectedItems.Count
-                If lblLos.SelectedItems(i - 1).ToString <> "" Then
-                    LosStr = LosStr + SqlText(lblLos.SelectedItems(i - 1).ToString) + ","
+            For i = 1 To lstLos.SelectedItems.Count
+                If lstLos.SelectedItems(i - 1).ToString <> "" Then
+                    LosStr = LosStr + SqlText(lstLos.SelectedItems(i - 1).ToString) + ","
                     AnzLose += 1
                 End If
             Next i
@@ -199,8 +199,8 @@ Partial Public Class F_Start
             If Len(LosStr) = 0 Then
                 LosStr = ""
                 AnzLose = 0
-                For i = 1 To lblLos.Items.Count
-                    LosStr = LosStr + SqlText(lblLos.Items(i - 1).ToString) + ","
+                For i = 1 To lstLos.Items.Count
+                    LosStr = LosStr + SqlText(lstLos.Items(i - 1).ToString) + ","
                     AnzLose += 1
                 Next i
                 If Len(LosStr) > 0 And Strings.Right(LosStr, 1) = "," Then
@@ -209,9 +209,9 @@ Partial Public Class F_Start
             End If
         Else
             AnzLose = 0
-            For i = 1 To lblLos.SelectedItems.Count
-                If lblLos.SelectedItems(i - 1).ToString <> "" Then
-                    LosStr = LosStr + SqlText(lblLos.SelectedItems(i - 1).ToString) + ","
+            For i = 1 To lstLos.SelectedItems.Count
+                If lstLos.SelectedItems(i - 1).ToString <> "" Then
+                    LosStr = LosStr + SqlText(lstLos.SelectedItems(i - 1).ToString) + ","
                     AnzLose += 1
                 End If
             Next i
@@ -233,8 +233,8 @@ Partial Public Class F_Start
             Else
                 LosStr = ""
                 AnzLose = 0
-                For i = 1 To lblLos.Items.Count
-                    LosStr = LosStr + SqlText(lblLos.Items(i - 1).ToString) + ","
+                For i = 1 To lstLos.Items.Count
+                    LosStr = LosStr + SqlText(lstLos.Items(i - 1).ToString) + ","
                     AnzLose += 1
                 Next i
                 If Len(LosStr) > 0 And Strings.Right(LosStr, 1) = "," Then

@@ -110,7 +110,7 @@ Partial Public Class F_Start
     ''' strings are loaded, so events raised while the form is set up can tell that it is still
     ''' starting.
     ''' </summary>
-    Private Sub frmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub F_Start_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
         Dim path As String = ""
         Dim ds As New DataSet

@@ -334,34 +334,34 @@ Partial Public Class F_Start
                 ' The header text comes from the file at wfpIniPath under the key "Headerline1".
                 ' The stored Value only supplies its position. The file is read on every call, so
                 ' the text reflects the file at the time these settings are applied.
-                lblHeaderLine1 = LoadWfpIni("Headerline1", wfpIniPath)
-                lblHeaderLine1Pos = Value
+                strHeaderLine1 = LoadWfpIni("Headerline1", wfpIniPath)
+                strHeaderLine1Pos = Value
             Case UCase("ini.headerline2")
-                lblHeaderLine2 = LoadWfpIni("Headerline2", wfpIniPath)
-                lblHeaderLine2Pos = Value
+                strHeaderLine2 = LoadWfpIni("Headerline2", wfpIniPath)
+                strHeaderLine2Pos = Value
             Case UCase("ini.headerline3")
-                lblHeaderLine3 = LoadWfpIni("Headerline3", wfpIniPath)
-                lblHeaderLine3Pos = Value
+                strHeaderLine3 = LoadWfpIni("Headerline3", wfpIniPath)
+                strHeaderLine3Pos = Value
             Case UCase("ini.headerline4")
-                lblHeaderLine4 = LoadWfpIni("Headerline4", wfpIniPath)
-                lblHeaderLine4Pos = Value
+                strHeaderLine4 = LoadWfpIni("Headerline4", wfpIniPath)
+                strHeaderLine4Pos = Value
             Case UCase("ini.headerline5")
-                lblHeaderLine5 = LoadWfpIni("Headerline5", wfpIniPath)
-                lblHeaderLine5Pos = Value
+                strHeaderLine5 = LoadWfpIni("Headerline5", wfpIniPath)
+                strHeaderLine5Pos = Value
             Case UCase("ini.headerline6")
-                lblHeaderLine6 = LoadWfpIni("Headerline6", wfpIniPath)
-                lblHeaderLine6Pos = Value
+                strHeaderLine6 = LoadWfpIni("Headerline6", wfpIniPath)
+                strHeaderLine6Pos = Value
             Case UCase("ini.headerline7")
-                lblHeaderLine7 = LoadWfpIni("Headerline7", wfpIniPath)
-                lblHeaderLine7Pos = Value
+                strHeaderLine7 = LoadWfpIni("Headerline7", wfpIniPath)
+                strHeaderLine7Pos = Value
             Case UCase("ini.headerline8")
-                lblHeaderLine8 = LoadWfpIni("Headerline8", wfpIniPath)
-                lblHeaderLine8Pos = Value
+                strHeaderLine8 = LoadWfpIni("Headerline8", wfpIniPath)
+                strHeaderLine8Pos = Value
             ' Same split as the header lines: the picture entry comes from the file under
             ' "Headerpicture1", and Value gives its position.
             Case UCase("ini.headerpicture1")
-                lblHeaderPicture1 = LoadWfpIni("Headerpicture1", wfpIniPath)
-                lblHeaderPicture1Pos = Value
+                strHeaderPicture1 = LoadWfpIni("Headerpicture1", wfpIniPath)
+                strHeaderPicture1Pos = Value
         End Select
     End Sub
 #End Region

@@ -9,20 +9,20 @@ Partial Public Class F_Start
     Private Sub WriteEinzeln()
         Dim ds1, ds2, ds3, ds4 As New DataSet
         Dim s, strSql, strSort As String
-        Dim i, iCC, iOber, iOzweit As Integer
+        Dim i, iCC, iDSArt, iDSArtAlt As Integer
         Dim strPolt, strLos As String
         Dim lWaldort As Long
         Dim strKoord1, strKoord2 As String
-        Dim dKubaEp, dKubaEsum As Double
+        Dim dKubaEp, dStkEsum As Double
         Dim lAlteMantelID As Long
 
         Dim dKuba, dStk As Double
 
         Dim lMantel As Long
 
-        Dim iOber1 As Short = 0
+        Dim iStartSpalte As Short = 0
         Dim i8 As Integer
-        Dim i9, i10 As Integer
+        Dim iHoehenSpalte, iHoehenNr As Integer
 
         'Einzelstammliste
         strSort = ""
@@ -132,14 +132,14 @@ Partial Public Class F_Start
 
         ds1 = sql.Execute(strSql)
 
-        ' sZeileWaldort holds the first row of the current group's block. The per-group number
+        ' GruppenStartZeile holds the first row of the current group's block. The per-group number
         ' formats are applied from this row down to Zeile - 1.
-        Dim sZeileWaldort As Double
+        Dim GruppenStartZeile As Double
 
         ' These start values mean "nothing written yet". strPolt "0" matches the no-pile value,
         ' and the coordinate strings start empty.
-        sZeileWaldort = Zeile
-        iOzweit = 0
+        GruppenStartZeile = Zeile
+        iDSArtAlt = 0
         lWaldort = 0
         strPolt = "0"
         strLos = ""
@@ -152,73 +152,73 @@ Partial Public Class F_Start
         ' back.
         Do While i <= (ds1.Tables(0).Rows.Count - 1)
             ' DSART always comes back as "1" to "7" from the CASE in the query. So it never equals
-            ' the starting iOzweit of 0, and the first row always opens a group.
-            iOber = CInt(ds1.Tables(0).Rows(i).Item("DSART") & "")
+            ' the starting iDSArtAlt of 0, and the first row always opens a group.
+            iDSArt = CInt(ds1.Tables(0).Rows(i).Item("DSART") & "")
 
             'Wenn sich was ändert
-            If iOber <> iOzweit Then
+            If iDSArt <> iDSArtAlt Then
                 'Den alten Header ergänzen
-                Select Case iOzweit
-                    ' This closes the previous group by formatting its rows from sZeileWaldort to
-                    ' Zeile - 1. On the first row iOzweit is 0, so no case matches and only the
+                Select Case iDSArtAlt
+                    ' This closes the previous group by formatting its rows from GruppenStartZeile to
+                    ' Zeile - 1. On the first row iDSArtAlt is 0, so no case matches and only the
                     ' new header is written.
                     Case 1, 5 'Einzmmm
-                        objExcel.Range("G" & Trim(Str(sZeileWaldort)) & ":G" & Trim(Str(Zeile - 1))).Select()
+                        objExcel.Range("G" & Trim(Str(GruppenStartZeile)) & ":G" & Trim(Str(Zeile - 1))).Select()
                         'schonend, vielleicht bn' versteckt
                         objExcel.Selection.NumberFormat = "0.0"
-                        objExcel.Range("J" & Trim(Str(sZeileWaldort)) & ":J" & Trim(Str(Zeile - 1))).Select()
+                        objExcel.Range("J" & Trim(Str(GruppenStartZeile)) & ":J" & Trim(Str(Zeile - 1))).Select()
                         ' strFormat is the volume number format. It is used for every volume
                         ' column.
                         objExcel.Selection.NumberFormat = strFormat
-                        objExcel.Range("B" & Trim(Str(sZeileWaldort)) & ":B" & Trim(Str(Zeile - 1))).Select()
+                        objExcel.Range("B" & Trim(Str(GruppenStartZeile)) & ":B" & Trim(Str(Zeile - 1))).Select()
                         objExcel.Selection.HorizontalAlignment = Microsoft.Office.Interop.Excel.Constants.xlRight
                     Case 2 'Kalam
-                        objExcel.Range("F" & Trim(Str(sZeileWaldort)) & ":F" & Trim(Str(Zeile - 1))).Select()
+                        objExcel.Range("F" & Trim(Str(GruppenStartZeile)) & ":F" & Trim(Str(Zeile - 1))).Select()
                         'm (min-max)
                         objExcel.Selection.NumberFormat = "0.0"
 
-                        objExcel.Range("G" & Trim(Str(sZeileWaldort)) & ":G" & Trim(Str(Zeile - 1))).Select()
+                        objExcel.Range("G" & Trim(Str(GruppenStartZeile)) & ":G" & Trim(Str(Zeile - 1))).Select()
                         '3Rm
                         objExcel.Selection.NumberFormat = "0.000"
 
-                        objExcel.Range("I" & Trim(Str(sZeileWaldort)) & ":I" & Trim(Str(Zeile - 1))).Select()
+                        objExcel.Range("I" & Trim(Str(GruppenStartZeile)) & ":I" & Trim(Str(Zeile - 1))).Select()
                         'srm
                         objExcel.Selection.NumberFormat = "0.000"
 
-                        objExcel.Range("J" & Trim(Str(sZeileWaldort)) & ":J" & Trim(Str(Zeile - 1))).Select()
+                        objExcel.Range("J" & Trim(Str(GruppenStartZeile)) & ":J" & Trim(Str(Zeile - 1))).Select()
                         objExcel.Selection.NumberFormat = strFormat
                     Case 3 '  Kallam urrm
-                        objExcel.Range("G" & Trim(Str(sZeileWaldort)) & ":I" & Trim(Str(Zeile - 1))).Select()
+                        objExcel.Range("G" & Trim(Str(GruppenStartZeile)) & ":I" & Trim(Str(Zeile - 1))).Select()
                         objExcel.Selection.NumberFormat = "0.00"
 
-                        objExcel.Range("I" & Trim(Str(sZeileWaldort)) & ":I" & Trim(Str(Zeile - 1))).Select()
+                        objExcel.Range("I" & Trim(Str(GruppenStartZeile)) & ":I" & Trim(Str(Zeile - 1))).Select()
                         objExcel.Selection.NumberFormat = strFormat
 
                     Case 4 ' gewicht
-                        objExcel.Range("G" & Trim(Str(sZeileWaldort)) & ":I" & Trim(Str(Zeile - 1))).Select()
+                        objExcel.Range("G" & Trim(Str(GruppenStartZeile)) & ":I" & Trim(Str(Zeile - 1))).Select()
                         objExcel.Selection.NumberFormat = "0.000"
 
-                        objExcel.Range("I" & Trim(Str(sZeileWaldort)) & ":I" & Trim(Str(Zeile - 1))).Select()
+                        objExcel.Range("I" & Trim(Str(GruppenStartZeile)) & ":I" & Trim(Str(Zeile - 1))).Select()
                         objExcel.Selection.NumberFormat = strFormat
 
                     Case 6
-                        objExcel.Range("J" & Trim(Str(sZeileWaldort)) & ":J" & Trim(Str(Zeile - 1))).Select()
+                        objExcel.Range("J" & Trim(Str(GruppenStartZeile)) & ":J" & Trim(Str(Zeile - 1))).Select()
                         objExcel.Selection.NumberFormat = strFormat
 
                     Case 7
                         ' F:H gets two decimals first, then H is switched to the volume format.
-                        objExcel.Range("F" & Trim(Str(sZeileWaldort)) & ":H" & Trim(Str(Zeile - 1))).Select()
+                        objExcel.Range("F" & Trim(Str(GruppenStartZeile)) & ":H" & Trim(Str(Zeile - 1))).Select()
                         objExcel.Selection.NumberFormat = "0.00"
-                        objExcel.Range("H" & Trim(Str(sZeileWaldort)) & ":H" & Trim(Str(Zeile - 1))).Select()
+                        objExcel.Range("H" & Trim(Str(GruppenStartZeile)) & ":H" & Trim(Str(Zeile - 1))).Select()
                         objExcel.Selection.NumberFormat = strFormat
                 End Select
 
                 ' The formats for the extra columns are applied only to the single row Zeile.
-                ' Their columns are offset by iOber1, the value returned by the last
+                ' Their columns are offset by iStartSpalte, the value returned by the last
                 ' WriteUeberschrift call.
                 For iCC = 0 To UBound(FEinzeln)
                     If FEinzeln(iCC).Form <> "" Then
-                        objExcel.ActiveSheet.cells(Zeile, iOber1 + iCC).Select()
+                        objExcel.ActiveSheet.cells(Zeile, iStartSpalte + iCC).Select()
                         objExcel.Selection.NumberFormat = FEinzeln(iCC).Form
                     End If
                 Next
@@ -232,19 +232,19 @@ Partial Public Class F_Start
                 lMantel = CInt(ds1.Tables(0).Rows(i).Item("ID_MANTEL").ToString)
 
                 objExcel.Range(s).Font.Bold = True
-                iOzweit = iOber
+                iDSArtAlt = iDSArt
 
                 ' A shell group whose id differs from the last printed shell opens with layout 8,
                 ' which is the per-shell detail layout. GEWICHT_LUTRO is not passed for it. All
                 ' other groups use the header for their own DSART.
-                If lMantel <> lAlteMantelID And iOber = 6 Then
-                    iOber1 = WriteUeberschrift(8, False, ds1.Tables(0).Rows(i).Item("einheit"))
+                If lMantel <> lAlteMantelID And iDSArt = 6 Then
+                    iStartSpalte = WriteUeberschrift(8, False, ds1.Tables(0).Rows(i).Item("einheit"))
                 Else
-                    iOber1 = WriteUeberschrift(iOber, ds1.Tables(0).Rows(i).Item("GEWICHT_LUTRO"), ds1.Tables(0).Rows(i).Item("einheit"))
+                    iStartSpalte = WriteUeberschrift(iDSArt, ds1.Tables(0).Rows(i).Item("GEWICHT_LUTRO"), ds1.Tables(0).Rows(i).Item("einheit"))
                 End If
 
                 ' The format range for the new group starts one row above the current Zeile.
-                sZeileWaldort = Zeile - 1
+                GruppenStartZeile = Zeile - 1
 
             End If
 
@@ -283,7 +283,7 @@ Partial Public Class F_Start
             End If
 
 
-            Select Case iOber
+            Select Case iDSArt
 
                     'Einzelstamm
                 Case 1, 5
@@ -382,7 +382,7 @@ Partial Public Class F_Start
                             s = "A" & Trim(Str(Zeile))
                             objExcel.Range(s).Value = LoadString(1040) & " " & LoadString(1801)
                             objExcel.Range(s).Font.Bold = True
-                            iOber1 = WriteUeberschrift(8, False, ds1.Tables(0).Rows(i).Item("einheit"))
+                            iStartSpalte = WriteUeberschrift(8, False, ds1.Tables(0).Rows(i).Item("einheit"))
                         End If
 
                         strSql = "SELECT HAB_LOS_KOPF.LOSNR as LOS, HAB.NUMMER as BLNR, " & vbCr
@@ -450,10 +450,10 @@ Partial Public Class F_Start
 
                         objExcel.Range("A" & Trim(Str(Zeile))).Value = "Mantelvermessung (Hochrechnung)"
                         objExcel.Range("A" & Trim(Str(Zeile))).Font.Bold = True
-                        iOber1 = WriteUeberschrift(iOber, False, ds1.Tables(0).Rows(i).Item("einheit"))
+                        iStartSpalte = WriteUeberschrift(iDSArt, False, ds1.Tables(0).Rows(i).Item("einheit"))
                         dKuba = 0
                         dStk = 0
-                        dKubaEsum = 0
+                        dStkEsum = 0
                         dKubaEp = 0
                         ' Resetting strPolt to "0" forces the next pile header to be written again
                         ' below the extrapolation header.
@@ -493,7 +493,7 @@ Partial Public Class F_Start
                     ' The `& ""` turns the field into a string, which is then converted back to
                     ' Double for the addition.
                     dKubaEp = dKubaEp + ds1.Tables(0).Rows(i).Item("KUBATUR") & ""
-                    dKubaEsum = dKubaEsum + ds1.Tables(0).Rows(i).Item("STK") & ""
+                    dStkEsum = dStkEsum + ds1.Tables(0).Rows(i).Item("STK") & ""
 
                 Case 7
                     objExcel.Range("A" & Trim(Str(Zeile))).Value = ds1.Tables(0).Rows(i).Item("LOS") & ""
@@ -514,9 +514,9 @@ Partial Public Class F_Start
             For i8 = 0 To UBound(FEinzeln)
                 If FEinzeln(i8).Feldname <> "" Then
                     ' Extra columns are read back by the same string used as the alias in the
-                    ' SELECT. Their columns start at iOber1, the offset returned by the current
+                    ' SELECT. Their columns start at iStartSpalte, the offset returned by the current
                     ' header.
-                    objExcel.ActiveSheet.cells(Zeile, iOber1 + i8) = ds1.Tables(0).Rows(i).Item(FEinzeln(i8).Feldname)
+                    objExcel.ActiveSheet.cells(Zeile, iStartSpalte + i8) = ds1.Tables(0).Rows(i).Item(FEinzeln(i8).Feldname)
                 End If
             Next
 
@@ -531,7 +531,7 @@ Partial Public Class F_Start
             End If
 
             'die Höhen
-            If iOber = 7 And lHöhen Then
+            If iDSArt = 7 And lHöhen Then
                 ' Height details are written only for type 7 rows when lHöhen is set and a height
                 ' header is linked.
                 If ds1.Tables(0).Rows(i).Item("STAPELLANGE") & "" <> "" Then
@@ -578,10 +578,10 @@ Partial Public Class F_Start
                                 objExcel.Cells(Zeile + 1, 8) = "" & ds3.Tables(0).Rows(0).Item("HOEHE_B_V") & "m"
                             End If
                             Zeile = Zeile + 2
-                            ' i9 is the column slot from 1 to 9, and i10 is the 1-based height
+                            ' iHoehenSpalte is the column slot from 1 to 9, and iHoehenNr is the 1-based height
                             ' number that also indexes ds4.
-                            i9 = 1
-                            i10 = 1
+                            iHoehenSpalte = 1
+                            iHoehenNr = 1
 
 
                             'vorne:
@@ -611,14 +611,14 @@ Partial Public Class F_Start
                                 ' the value. For example, 20 heights fill pairs of 9, 9 and 2, so
                                 ' Zeile moves 4 inside the loop and 2 after it. Exactly 9 heights
                                 ' wrap at the end and leave one empty pair.
-                                Do While i10 <= ds4.Tables(0).Rows.Count
+                                Do While iHoehenNr <= ds4.Tables(0).Rows.Count
                                     ' The leading apostrophe makes Excel keep the counter as text.
-                                    objExcel.Cells(Zeile, i9 + 1) = "'" & i10
-                                    objExcel.Cells(Zeile + 1, i9 + 1) = ds4.Tables(0).Rows(i10 - 1).Item("HEIGHT") & "m"
-                                    i9 += 1
-                                    i10 += 1
-                                    If i9 > 9 Then
-                                        i9 = 1
+                                    objExcel.Cells(Zeile, iHoehenSpalte + 1) = "'" & iHoehenNr
+                                    objExcel.Cells(Zeile + 1, iHoehenSpalte + 1) = ds4.Tables(0).Rows(iHoehenNr - 1).Item("HEIGHT") & "m"
+                                    iHoehenSpalte += 1
+                                    iHoehenNr += 1
+                                    If iHoehenSpalte > 9 Then
+                                        iHoehenSpalte = 1
                                         Zeile = Zeile + 2
                                     End If
                                 Loop
@@ -649,8 +649,8 @@ Partial Public Class F_Start
                             Zeile = Zeile + 2
                             ' The counters are reset so rear heights are numbered from 1 again,
                             ' starting in column 2.
-                            i9 = 1
-                            i10 = 1
+                            iHoehenSpalte = 1
+                            iHoehenNr = 1
 
 
                             'hinten:
@@ -673,13 +673,13 @@ Partial Public Class F_Start
                                 objExcel.Range("B" & Trim(Str(Zeile))).Value = "Höhen Teil A hinten:"
                                 objExcel.Range("B" & Trim(Str(Zeile))).Font.Bold = True
                                 Zeile = Zeile + 1
-                                Do While i10 <= ds4.Tables(0).Rows.Count
-                                    objExcel.Cells(Zeile, i9 + 1) = "'" & i10
-                                    objExcel.Cells(Zeile + 1, i9 + 1) = ds4.Tables(0).Rows(i10 - 1).Item("HEIGHT") & "m"
-                                    i9 += 1
-                                    i10 += 1
-                                    If i9 > 9 Then
-                                        i9 = 1
+                                Do While iHoehenNr <= ds4.Tables(0).Rows.Count
+                                    objExcel.Cells(Zeile, iHoehenSpalte + 1) = "'" & iHoehenNr
+                                    objExcel.Cells(Zeile + 1, iHoehenSpalte + 1) = ds4.Tables(0).Rows(iHoehenNr - 1).Item("HEIGHT") & "m"
+                                    iHoehenSpalte += 1
+                                    iHoehenNr += 1
+                                    If iHoehenSpalte > 9 Then
+                                        iHoehenSpalte = 1
                                         Zeile = Zeile + 2
                                     End If
                                 Loop
@@ -710,7 +710,7 @@ Partial Public Class F_Start
             ' Shell rows need their totals closed when the shell changes, so the loop peeks at the
             ' next row's ID_MANTEL and then steps i back. At the end of the data it uses -1, which
             ' never equals a stored shell id, so the last shell always gets its totals row.
-            If iOber = 6 Then
+            If iDSArt = 6 Then
                 i += 1
                 If i < ds1.Tables(0).Rows.Count Then
                     ' The string value is implicitly converted to Long. A following row without a
@@ -723,12 +723,12 @@ Partial Public Class F_Start
                 End If
 
                 ' This writes the extrapolation totals for the shell that just ended. G gets
-                ' dKubaEsum, which sums the piece counts (STK), and H gets dKubaEp, which sums the
+                ' dStkEsum, which sums the piece counts (STK), and H gets dKubaEp, which sums the
                 ' volumes (KUBATUR).
                 If lMantel <> lAlteMantelID Then
                     Zeile = Zeile + 1
                     objExcel.Range("A" & Trim(Str(Zeile))).Value = "Gesamt"
-                    objExcel.Range("G" & Trim(Str(Zeile))).Value = dKubaEsum
+                    objExcel.Range("G" & Trim(Str(Zeile))).Value = dStkEsum
                     objExcel.Range("H" & Trim(Str(Zeile))).Value = dKubaEp
                     objExcel.Range("H" & Trim(Str(Zeile)) & ":H" & Trim(Str(Zeile))).Select()
                     objExcel.Selection.NumberFormat = strFormat
@@ -742,57 +742,57 @@ Partial Public Class F_Start
             Zeile = Zeile + 1
         Loop
 
-        Select Case iOzweit
+        Select Case iDSArtAlt
             Case 1, 5 'Einzmmm
-                objExcel.Range("G" & Trim(Str(sZeileWaldort)) & ":G" & Trim(Str(Zeile - 1))).Select()
+                objExcel.Range("G" & Trim(Str(GruppenStartZeile)) & ":G" & Trim(Str(Zeile - 1))).Select()
                 'schonend, vielleicht bn' versteckt
                 objExcel.Selection.NumberFormat = "0.0"
-                objExcel.Range("J" & Trim(Str(sZeileWaldort)) & ":J" & Trim(Str(Zeile - 1))).Select()
+                objExcel.Range("J" & Trim(Str(GruppenStartZeile)) & ":J" & Trim(Str(Zeile - 1))).Select()
                 objExcel.Selection.NumberFormat = strFormat
-                objExcel.Range("B" & Trim(Str(sZeileWaldort)) & ":B" & Trim(Str(Zeile - 1))).Select()
+                objExcel.Range("B" & Trim(Str(GruppenStartZeile)) & ":B" & Trim(Str(Zeile - 1))).Select()
                 objExcel.Selection.HorizontalAlignment = Microsoft.Office.Interop.Excel.Constants.xlRight
             Case 2 'Kalam
-                objExcel.Range("F" & Trim(Str(sZeileWaldort)) & ":F" & Trim(Str(Zeile - 1))).Select()
+                objExcel.Range("F" & Trim(Str(GruppenStartZeile)) & ":F" & Trim(Str(Zeile - 1))).Select()
                 'm (min-max)
                 objExcel.Selection.NumberFormat = "0.0"
 
-                objExcel.Range("G" & Trim(Str(sZeileWaldort)) & ":G" & Trim(Str(Zeile - 1))).Select()
+                objExcel.Range("G" & Trim(Str(GruppenStartZeile)) & ":G" & Trim(Str(Zeile - 1))).Select()
                 '3Rm
                 objExcel.Selection.NumberFormat = "0.000"
 
-                objExcel.Range("I" & Trim(Str(sZeileWaldort)) & ":I" & Trim(Str(Zeile - 1))).Select()
+                objExcel.Range("I" & Trim(Str(GruppenStartZeile)) & ":I" & Trim(Str(Zeile - 1))).Select()
                 'srm
                 objExcel.Selection.NumberFormat = "0.000"
 
-                objExcel.Range("J" & Trim(Str(sZeileWaldort)) & ":J" & Trim(Str(Zeile - 1))).Select()
+                objExcel.Range("J" & Trim(Str(GruppenStartZeile)) & ":J" & Trim(Str(Zeile - 1))).Select()
                 objExcel.Selection.NumberFormat = strFormat
             Case 3 '  Kallam urrm
-                objExcel.Range("G" & Trim(Str(sZeileWaldort)) & ":I" & Trim(Str(Zeile - 1))).Select()
+                objExcel.Range("G" & Trim(Str(GruppenStartZeile)) & ":I" & Trim(Str(Zeile - 1))).Select()
                 objExcel.Selection.NumberFormat = "0.00"
 
-                objExcel.Range("I" & Trim(Str(sZeileWaldort)) & ":I" & Trim(Str(Zeile - 1))).Select()
+                objExcel.Range("I" & Trim(Str(GruppenStartZeile)) & ":I" & Trim(Str(Zeile - 1))).Select()
                 objExcel.Selection.NumberFormat = strFormat
             Case 4 'Gewicht
-                objExcel.Range("G" & Trim(Str(sZeileWaldort)) & ":I" & Trim(Str(Zeile - 1))).Select()
+                objExcel.Range("G" & Trim(Str(GruppenStartZeile)) & ":I" & Trim(Str(Zeile - 1))).Select()
                 objExcel.Selection.NumberFormat = "0.000"
 
-                objExcel.Range("I" & Trim(Str(sZeileWaldort)) & ":I" & Trim(Str(Zeile - 1))).Select()
+                objExcel.Range("I" & Trim(Str(GruppenStartZeile)) & ":I" & Trim(Str(Zeile - 1))).Select()
                 objExcel.Selection.NumberFormat = strFormat
 
             Case 6
-                objExcel.Range("J" & Trim(Str(sZeileWaldort)) & ":J" & Trim(Str(Zeile - 1))).Select()
+                objExcel.Range("J" & Trim(Str(GruppenStartZeile)) & ":J" & Trim(Str(Zeile - 1))).Select()
                 objExcel.Selection.NumberFormat = strFormat
             Case 7
-                objExcel.Range("F" & Trim(Str(sZeileWaldort)) & ":H" & Trim(Str(Zeile - 1))).Select()
+                objExcel.Range("F" & Trim(Str(GruppenStartZeile)) & ":H" & Trim(Str(Zeile - 1))).Select()
                 objExcel.Selection.NumberFormat = "0.00"
-                objExcel.Range("H" & Trim(Str(sZeileWaldort)) & ":H" & Trim(Str(Zeile - 1))).Select()
+                objExcel.Range("H" & Trim(Str(GruppenStartZeile)) & ":H" & Trim(Str(Zeile - 1))).Select()
                 objExcel.Selection.NumberFormat = strFormat
         End Select
 
 
         For iCC = 0 To UBound(FEinzeln)
             If FEinzeln(iCC).Form <> "" Then
-                objExcel.ActiveSheet.cells(Zeile, iOber1 + iCC).Select()
+                objExcel.ActiveSheet.cells(Zeile, iStartSpalte + iCC).Select()
                 objExcel.Selection.NumberFormat = FEinzeln(iCC).Form
             End If
         Next

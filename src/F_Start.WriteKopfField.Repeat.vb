@@ -1,7 +1,7 @@
 Partial Public Class F_Start
     Inherits System.Windows.Forms.Form
 
-    Private Sub WriteKopfField(Feld As String, strID As Long, lUntereinander As Boolean, Optional strString As String = "", Optional bLeereKopfzeilen As Boolean = False)
+    Private Sub WriteKopfField(Feld As String, strID As Long, lUntereinander As Boolean, Optional strZusatz As String = "", Optional bLeereKopfzeilen As Boolean = False)
         Dim sqlStr As String
         Dim strKopf As String
         Dim objKopf As DataSet
@@ -74,7 +74,7 @@ Partial Public Class F_Start
 
 
             ' In this mode all values go comma-joined into one D cell, with one bold label in A.
-            ' strString is appended to the label only here.
+            ' strZusatz is appended to the label only here.
             For Each objData As DataRow In objKopf.Tables(0).Rows
 
                 ' Empty and NULL values still add a comma. Rows "A", "", "B" give "A,,B,", and
@@ -92,7 +92,7 @@ Partial Public Class F_Start
             ' A single empty row reduces to "", so nothing is written unless bLeereKopfzeilen asks
             ' for the line anyway.
             If strAllreadyInserted <> "" Or bLeereKopfzeilen Then
-                objExcel.Range("A" & Trim(Str(Zeile))).Value = LoadString(strID) & strString
+                objExcel.Range("A" & Trim(Str(Zeile))).Value = LoadString(strID) & strZusatz
                 objExcel.Range("A" & Trim(Str(Zeile))).Font.Bold = True
                 ' Set the text format before writing the value so Excel keeps it as typed and does
                 ' not turn strings such as "007" or "1,5" into numbers.
@@ -143,7 +143,7 @@ Partial Public Class F_Start
     ''' This works like WriteKopfField, but the caller supplies the whole query. Query errors are
     ''' not caught here.
     ''' </summary>
-    Private Sub FindKopf(Feld As String, Sqlstr As String, strID As Long, lUntereinander As Boolean, Optional strString As String = "", Optional bLeereKopfzeilen As Boolean = False)
+    Private Sub FindKopf(Feld As String, Sqlstr As String, strID As Long, lUntereinander As Boolean, Optional strZusatz As String = "", Optional bLeereKopfzeilen As Boolean = False)
         Dim strKopf As String
         Dim objKopf As DataSet
         Dim strAllreadyInserted As String
@@ -165,7 +165,7 @@ Partial Public Class F_Start
             End If
 
             If strAllreadyInserted <> "" Or bLeereKopfzeilen Then
-                objExcel.Range("A" & Trim(Str(Zeile))).Value = LoadString(strID) & strString
+                objExcel.Range("A" & Trim(Str(Zeile))).Value = LoadString(strID) & strZusatz
                 objExcel.Range("A" & Trim(Str(Zeile))).Font.Bold = True
                 objExcel.Range("D" & Trim(Str(Zeile))).NumberFormat = "@"
                 objExcel.Range("D" & Trim(Str(Zeile))).Value = strAllreadyInserted

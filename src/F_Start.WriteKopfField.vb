@@ -6,7 +6,7 @@ Partial Public Class F_Start
 
 #Region "neue Kopf- und Fußfelder"
 
-    Private Sub WriteKopfField(Feld As String, strID As Long, lUntereinander As Boolean, Optional strString As String = "", Optional bLeereKopfzeilen As Boolean = False)
+    Private Sub WriteKopfField(Feld As String, strID As Long, lUntereinander As Boolean, Optional strZusatz As String = "", Optional bLeereKopfzeilen As Boolean = False)
 
         'Dieser Teil liest bereits die Fussfelder zur weiteren Konvertierung von einzelnen Codes in vollen String aus
 
@@ -91,8 +91,8 @@ Partial Public Class F_Start
                 If Mid(FeldString, Len(FeldString), 1) = "," Then FeldString = Mid(FeldString, 1, Len(FeldString) - 1)
             End If
             If FeldString <> "" Or bLeereKopfzeilen Then
-                ' strString is added to the label only in one-line mode. The list mode ignores it.
-                objExcel.Range("A" & Trim(Str(Zeile))).Value = LoadString(strID) & strString
+                ' strZusatz is added to the label only in one-line mode. The list mode ignores it.
+                objExcel.Range("A" & Trim(Str(Zeile))).Value = LoadString(strID) & strZusatz
                 objExcel.Range("A" & Trim(Str(Zeile))).Font.Bold = True
                 ' The text format is set before the value so Excel keeps entries such as
                 ' leading-zero numbers or comma decimals as text instead of converting them.
@@ -137,7 +137,7 @@ Partial Public Class F_Start
     ''' Same output as WriteKopfField, but it runs a query from the caller and uses only its first
     ''' column. Query errors are not caught here.
     ''' </summary>
-    Private Sub FindKopf(Feld As String, Sqlstr As String, strID As Long, lUntereinander As Boolean, Optional strString As String = "", Optional bLeereKopfzeilen As Boolean = False)
+    Private Sub FindKopf(Feld As String, Sqlstr As String, strID As Long, lUntereinander As Boolean, Optional strZusatz As String = "", Optional bLeereKopfzeilen As Boolean = False)
 
         'Dieser Teil liest bereits die Fussfelder zur weiteren Konvertierung von einzelnen Codes in vollen String aus
 
@@ -157,7 +157,7 @@ Partial Public Class F_Start
                 If Mid(FeldString, Len(FeldString), 1) = "," Then FeldString = Mid(FeldString, 1, Len(FeldString) - 1)
             End If
             If FeldString <> "" Or bLeereKopfzeilen Then
-                objExcel.Range("A" & Trim(Str(Zeile))).Value = LoadString(strID) & strString
+                objExcel.Range("A" & Trim(Str(Zeile))).Value = LoadString(strID) & strZusatz
                 objExcel.Range("A" & Trim(Str(Zeile))).Font.Bold = True
                 objExcel.Range("D" & Trim(Str(Zeile))).NumberFormat = "@"
                 objExcel.Range("D" & Trim(Str(Zeile))).Value = FeldString

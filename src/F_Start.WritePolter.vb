@@ -214,7 +214,7 @@ Partial Public Class F_Start
         Dim strvalue As String
         Dim cData As String
         Dim i As Integer, m As Integer
-        Dim K() As String
+        Dim arrFields() As String
 
         ' DISTINCT includes the contract number, so an owner with several contracts is listed once
         ' per contract.
@@ -231,20 +231,20 @@ Partial Public Class F_Start
 
         dsSql = sql.Execute(strSql)
 
-        K = Split(Fields, ",")
+        arrFields = Split(Fields, ",")
 
         For i = 0 To dsSql.Tables(0).Rows.Count - 1
             cData = ""
-            For m = LBound(K) To UBound(K)
+            For m = LBound(arrFields) To UBound(arrFields)
                 strvalue = ""
 
-                If Trim(UCase(K(m))) = "" Then
+                If Trim(UCase(arrFields(m))) = "" Then
                     cData = cData & ","
                 Else
 
                     For j As Integer = 0 To dsSql.Tables(0).Columns.Count - 1
 
-                        If UCase(dsSql.Tables(0).Columns(j).ColumnName) = Trim(UCase(K(m))) Then
+                        If UCase(dsSql.Tables(0).Columns(j).ColumnName) = Trim(UCase(arrFields(m))) Then
 
                             If UCase(dsSql.Tables(0).Columns(j).ColumnName) = "KNr.:" Then
                                 cData = IIf(cData = "", "Nummer: " & dsSql.Tables(0).Rows(i).Item(j).ToString, cData & " Nummer: " & dsSql.Tables(0).Rows(i).Item(j).ToString)

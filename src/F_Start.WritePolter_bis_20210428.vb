@@ -14,16 +14,16 @@ Partial Public Class F_Start
         Dim strSQL As String
         Dim sqlData As DataSet
         Dim strWert As String
-        Dim strZeile1 As String = ""
-        Dim strZeile2 As String = ""
+        Dim strCoord1 As String = ""
+        Dim strCoord2 As String = ""
         Dim strGMS1 As String = ""
         Dim strGMS2 As String = ""
         Dim strNord As String = ""
         Dim strOst As String = ""
-        Dim strZeile3 As String = ""
-        Dim strZeile4 As String = ""
-        Dim strZeile5 As String = ""
-        Dim strFeldOhneNR As String = ""
+        Dim strAbfuhr As String = ""
+        Dim strLagerplatz As String = ""
+        Dim strBemerkung As String = ""
+        Dim strNLPolterID As String = ""
 
         strSQL = "SELECT ISNULL(SUM(HAB.KUBATUR),0) KUB, ISNULL(SUM(HAB.STK),0) STK, HAB_KOPF.NAME as LISTE, 
             CASE WHEN max(ISNULL(HAB_LOS_KOPF.LOSNR,'')) = min(ISNULL(HAB_LOS_KOPF.LOSNR,'')) then max(ISNULL(HAB_LOS_KOPF.LOSNR,'')) else  min(ISNULL(HAB_LOS_KOPF.LOSNR,'')) + '-' + max(ISNULL(HAB_LOS_KOPF.LOSNR,'')) end  AS LOS, 
@@ -50,30 +50,30 @@ Partial Public Class F_Start
             KUBATUR = sqlData.Tables(0).Rows(0).Item("KUB")
             Anzahl = sqlData.Tables(0).Rows(0).Item("stk")
 
-            strFeldOhneNR = sqlData.Tables(0).Rows(0).Item("NL_POLTER_ID") & ""
+            strNLPolterID = sqlData.Tables(0).Rows(0).Item("NL_POLTER_ID") & ""
 
-            strZeile1 = IIf(sqlData.Tables(0).Rows(0).Item("COORDINATE2") & "" <> "", "Nord: " & Strings.Left(sqlData.Tables(0).Rows(0).Item("COORDINATE2") & "", 9) & " ", "")
+            strCoord1 = IIf(sqlData.Tables(0).Rows(0).Item("COORDINATE2") & "" <> "", "Nord: " & Strings.Left(sqlData.Tables(0).Rows(0).Item("COORDINATE2") & "", 9) & " ", "")
             strGMS1 = GetGMS(sqlData.Tables(0).Rows(0).Item("COORDINATE2") & "")
             strNord = Replace(sqlData.Tables(0).Rows(0).Item("COORDINATE2") & "", ",", ".")
             strOst = Replace(sqlData.Tables(0).Rows(0).Item("COORDINATE1") & "", ",", ".")
-            If strGMS1 <> "" Then strZeile1 = strZeile1 & "(" & strGMS1 & ") "
-            strZeile2 = IIf(sqlData.Tables(0).Rows(0).Item("COORDINATE1") & "" <> "", "Ost: " & Strings.Left(sqlData.Tables(0).Rows(0).Item("COORDINATE1") & "", 9) & " ", "")
+            If strGMS1 <> "" Then strCoord1 = strCoord1 & "(" & strGMS1 & ") "
+            strCoord2 = IIf(sqlData.Tables(0).Rows(0).Item("COORDINATE1") & "" <> "", "Ost: " & Strings.Left(sqlData.Tables(0).Rows(0).Item("COORDINATE1") & "", 9) & " ", "")
             strGMS2 = GetGMS(sqlData.Tables(0).Rows(0).Item("COORDINATE1") & "")
-            If strGMS2 <> "" Then strZeile2 = strZeile2 & "(" & strGMS2 & ") "
-            strZeile3 = IIf(sqlData.Tables(0).Rows(0).Item("ABFUHR_LANG") & "" <> "", "Abfuhr: " & sqlData.Tables(0).Rows(0).Item("ABFUHR_LANG") & " ", "")
-            strZeile4 = IIf(sqlData.Tables(0).Rows(0).Item("LAGERPLATZ") & "" <> "", "Lagerplatz: " & sqlData.Tables(0).Rows(0).Item("LAGERPLATZ") & " ", "")
-            strZeile5 = IIf(sqlData.Tables(0).Rows(0).Item("BEMERKUNG") & "" <> "", "Bemerkung: " & sqlData.Tables(0).Rows(0).Item("BEMERKUNG") & "", "")
+            If strGMS2 <> "" Then strCoord2 = strCoord2 & "(" & strGMS2 & ") "
+            strAbfuhr = IIf(sqlData.Tables(0).Rows(0).Item("ABFUHR_LANG") & "" <> "", "Abfuhr: " & sqlData.Tables(0).Rows(0).Item("ABFUHR_LANG") & " ", "")
+            strLagerplatz = IIf(sqlData.Tables(0).Rows(0).Item("LAGERPLATZ") & "" <> "", "Lagerplatz: " & sqlData.Tables(0).Rows(0).Item("LAGERPLATZ") & " ", "")
+            strBemerkung = IIf(sqlData.Tables(0).Rows(0).Item("BEMERKUNG") & "" <> "", "Bemerkung: " & sqlData.Tables(0).Rows(0).Item("BEMERKUNG") & "", "")
         End If
 
-        If strFeldOhneNR <> "" Then
-            strFeldOhneNR = ", " & LoadString(2259) & ": " & strFeldOhneNR
+        If strNLPolterID <> "" Then
+            strNLPolterID = ", " & LoadString(2259) & ": " & strNLPolterID
         End If
 
 
-        objExcel.Range("A" & Trim(Str(Zeile))).Value = "PoltNr.:  " & strPolter & strFeldOhneNR & " ( " & Anzahl & " Stk " & KUBATUR & " Fm ) " & strZeile1 & strZeile2
+        objExcel.Range("A" & Trim(Str(Zeile))).Value = "PoltNr.:  " & strPolter & strNLPolterID & " ( " & Anzahl & " Stk " & KUBATUR & " Fm ) " & strCoord1 & strCoord2
         objExcel.Range("A" & Trim(Str(Zeile))).Font.Bold = True
         Zeile = Zeile + 1
-        strWert = strZeile3 & strZeile4 & strZeile5
+        strWert = strAbfuhr & strLagerplatz & strBemerkung
         If strWert <> "" Then
             objExcel.Range("A" & Trim(Str(Zeile))).Value = strWert
             objExcel.Range("A" & Trim(Str(Zeile))).Font.Bold = True

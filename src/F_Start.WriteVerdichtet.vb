@@ -14,7 +14,7 @@ Partial Public Class F_Start
         Dim strBez2 As String = ""
 
         Dim ds As DataSet
-        Dim Zeifu As Double
+        Dim BlockStartZeile As Double
         Dim intLast As Integer
         Dim DMSZ As Double
         Dim strSQL As String
@@ -105,8 +105,8 @@ Partial Public Class F_Start
         ValHs = ""
         ValGkl = ""
 
-        Dim u2 As Long
-        Zeifu = Zeile
+        Dim lZeile As Long
+        BlockStartZeile = Zeile
         intLast = 0
         Dim lFirst As Boolean = True
 
@@ -172,15 +172,15 @@ Partial Public Class F_Start
 
                         If lProzent = True Then
                             ' nimmt die Mengeneinheit und teilt sie durch den Gesamtwert
-                            For u2 = (Zeifu + 1) To Zeile
+                            For lZeile = (BlockStartZeile + 1) To Zeile
                                 Dim zzz As String
                                 ' Divides each row's m³ by the block total in H of the total row.
                                 ' For example, 2.5 / 10 shows as 25.0%. The total row divides by
                                 ' itself and shows 100.0%. Because these are formulas, the shares
                                 ' follow any later change in H.
-                                zzz = "=" & "H" & Trim$(Str$(u2)) & "/ H" & Trim$(Str$(Zeile))
-                                objExcel.Range("I" & Trim$(Str$(u2))).Formula = zzz
-                                objExcel.Range("I" & Trim$(Str$(u2))).NumberFormat = "0.0%"
+                                zzz = "=" & "H" & Trim$(Str$(lZeile)) & "/ H" & Trim$(Str$(Zeile))
+                                objExcel.Range("I" & Trim$(Str$(lZeile))).Formula = zzz
+                                objExcel.Range("I" & Trim$(Str$(lZeile))).NumberFormat = "0.0%"
 
                             Next
                         End If
@@ -189,15 +189,15 @@ Partial Public Class F_Start
                         Zeile = Zeile + 1
                         '...Formate
                         If lProzent = True And lDMSZ = True Then
-                            objExcel.Range("J" & Trim$(Str$(Zeifu)) & ":J" & Trim$(Str$(Zeile - 1))).Select()
+                            objExcel.Range("J" & Trim$(Str$(BlockStartZeile)) & ":J" & Trim$(Str$(Zeile - 1))).Select()
                             objExcel.Selection.NumberFormat = "0.00"
                         End If
                         If lProzent = False And lDMSZ = True Then
-                            objExcel.Range("I" & Trim$(Str$(Zeifu)) & ":I" & Trim$(Str$(Zeile - 1))).Select()
+                            objExcel.Range("I" & Trim$(Str$(BlockStartZeile)) & ":I" & Trim$(Str$(Zeile - 1))).Select()
                             objExcel.Selection.NumberFormat = "0.00"
                         End If
                         ' strFormat covers H for the whole block, including the total row.
-                        objExcel.Range("H" & Trim$(Str$(Zeifu)) & ":H" & Trim$(Str$(Zeile - 1))).Select()
+                        objExcel.Range("H" & Trim$(Str$(BlockStartZeile)) & ":H" & Trim$(Str$(Zeile - 1))).Select()
                         objExcel.Selection.NumberFormat = strFormat
 
                     Case 2, 7
@@ -242,19 +242,19 @@ Partial Public Class F_Start
 
                         If lProzent = True Then
                             ' nimmt die Mengeneinheit und teilt sie durch den Gesamtwert
-                            For u2 = (Zeifu + 1) To Zeile
+                            For lZeile = (BlockStartZeile + 1) To Zeile
                                 Dim zzz As String
-                                zzz = "=" & "H" & Trim$(Str$(u2)) & "/ H" & Trim$(Str$(Zeile))
-                                objExcel.Range("I" & Trim$(Str$(u2))).Formula = zzz
-                                objExcel.Range("I" & Trim$(Str$(u2))).NumberFormat = "0.0%"
+                                zzz = "=" & "H" & Trim$(Str$(lZeile)) & "/ H" & Trim$(Str$(Zeile))
+                                objExcel.Range("I" & Trim$(Str$(lZeile))).Formula = zzz
+                                objExcel.Range("I" & Trim$(Str$(lZeile))).NumberFormat = "0.0%"
 
                             Next
                         End If
                         Zeile = Zeile + 1
                         '...Formate
-                        objExcel.Range("G" & Trim$(Str$(Zeifu)) & ":H" & Trim$(Str$(Zeile - 1))).Select()
+                        objExcel.Range("G" & Trim$(Str$(BlockStartZeile)) & ":H" & Trim$(Str$(Zeile - 1))).Select()
                         objExcel.Selection.NumberFormat = "0.000"
-                        objExcel.Range("H" & Trim$(Str$(Zeifu)) & ":H" & Trim$(Str$(Zeile - 1))).Select()
+                        objExcel.Range("H" & Trim$(Str$(BlockStartZeile)) & ":H" & Trim$(Str$(Zeile - 1))).Select()
                         objExcel.Selection.NumberFormat = strFormat
                 End Select
                 If lStatistik Then
@@ -272,9 +272,9 @@ Partial Public Class F_Start
                 intLast = ds.Tables(0).Rows(k).Item("DSART")
                 '...Überschriften Verdichtung schreiben
                 Call WriteUebVerd(ds.Tables(0).Rows(k).Item("DSART"))
-                ' Zeifu is one row above the current Zeile. Percentage formulas start at Zeifu + 1
-                ' and the format ranges start at Zeifu; both run to the block's total row.
-                Zeifu = Zeile - 1
+                ' BlockStartZeile is one row above the current Zeile. Percentage formulas start at BlockStartZeile + 1
+                ' and the format ranges start at BlockStartZeile; both run to the block's total row.
+                BlockStartZeile = Zeile - 1
                 ZsKHa = 0
                 ZsKHs = 0
                 ZsKGkl = 0
@@ -498,11 +498,11 @@ Partial Public Class F_Start
 
                 If lProzent = True Then
                     ' nimmt die Mengeneinheit und teilt sie durch den Gesamtwert
-                    For u2 = (Zeifu + 1) To Zeile
+                    For lZeile = (BlockStartZeile + 1) To Zeile
                         Dim zzz As String
-                        zzz = "=" & "H" & Trim$(Str$(u2)) & "/ H" & Trim$(Str$(Zeile))
-                        objExcel.Range("I" & Trim$(Str$(u2))).Formula = zzz
-                        objExcel.Range("I" & Trim$(Str$(u2))).NumberFormat = "0.0%"
+                        zzz = "=" & "H" & Trim$(Str$(lZeile)) & "/ H" & Trim$(Str$(Zeile))
+                        objExcel.Range("I" & Trim$(Str$(lZeile))).Formula = zzz
+                        objExcel.Range("I" & Trim$(Str$(lZeile))).NumberFormat = "0.0%"
 
                     Next
 
@@ -530,15 +530,15 @@ Partial Public Class F_Start
                 Zeile = Zeile + 1
 
                 '...Formate
-                objExcel.Range("H" & Trim$(Str$(Zeifu)) & ":H" & Trim$(Str$(Zeile - 1))).Select()
+                objExcel.Range("H" & Trim$(Str$(BlockStartZeile)) & ":H" & Trim$(Str$(Zeile - 1))).Select()
                 objExcel.Selection.NumberFormat = strFormat
 
                 If lProzent = True And lDMSZ = True Then
-                    objExcel.Range("J" & Trim$(Str$(Zeifu)) & ":J" & Trim$(Str$(Zeile - 1))).Select()
+                    objExcel.Range("J" & Trim$(Str$(BlockStartZeile)) & ":J" & Trim$(Str$(Zeile - 1))).Select()
                     objExcel.Selection.NumberFormat = "0.00"
                 End If
                 If lProzent = False And lDMSZ = True Then
-                    objExcel.Range("I" & Trim$(Str$(Zeifu)) & ":I" & Trim$(Str$(Zeile - 1))).Select()
+                    objExcel.Range("I" & Trim$(Str$(BlockStartZeile)) & ":I" & Trim$(Str$(Zeile - 1))).Select()
                     objExcel.Selection.NumberFormat = "0.00"
                 End If
 
@@ -573,20 +573,20 @@ Partial Public Class F_Start
                 'Prozentangabe für m³ im HolzArt und HolzSorten-Block
                 If lProzent = True Then
                     ' nimmt die Mengeneinheit und teilt sie durch den Gesamtwert
-                    For u2 = (Zeifu + 1) To Zeile
+                    For lZeile = (BlockStartZeile + 1) To Zeile
                         Dim zzz As String
-                        zzz = "=" & "H" & Trim$(Str$(u2)) & "/ H" & Trim$(Str$(Zeile))
-                        objExcel.Range("I" & Trim$(Str$(u2))).Formula = zzz
-                        objExcel.Range("I" & Trim$(Str$(u2))).NumberFormat = "0.0%"
+                        zzz = "=" & "H" & Trim$(Str$(lZeile)) & "/ H" & Trim$(Str$(Zeile))
+                        objExcel.Range("I" & Trim$(Str$(lZeile))).Formula = zzz
+                        objExcel.Range("I" & Trim$(Str$(lZeile))).NumberFormat = "0.0%"
 
                     Next
                 End If
                 Zeile = Zeile + 1
 
                 '...Formate
-                objExcel.Range("G" & Trim$(Str$(Zeifu)) & ":H" & Trim$(Str$(Zeile - 1))).Select()
+                objExcel.Range("G" & Trim$(Str$(BlockStartZeile)) & ":H" & Trim$(Str$(Zeile - 1))).Select()
                 objExcel.Selection.NumberFormat = "0.000"
-                objExcel.Range("H" & Trim$(Str$(Zeifu)) & ":H" & Trim$(Str$(Zeile - 1))).Select()
+                objExcel.Range("H" & Trim$(Str$(BlockStartZeile)) & ":H" & Trim$(Str$(Zeile - 1))).Select()
                 objExcel.Selection.NumberFormat = strFormat
         End Select
 

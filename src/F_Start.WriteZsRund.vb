@@ -8,32 +8,32 @@ Partial Public Class F_Start
     ''' list.
     ''' </summary>
     Private Sub WriteZsRund(ByVal dsrs_row As DataRow, ByVal lFirst As Boolean, ByVal lEnd As Boolean)
-        Dim lRund As Integer
+        Dim iChange As Integer
         Dim lBereich As String
-        Dim lSpSt As String
+        Dim LetzteSpalte As String
 
 
-        lSpSt = "H"
-        If lProzent = True Or lDMSZ = True Then lSpSt = "I"
-        If lProzent = True And lDMSZ = True Then lSpSt = "J"
+        LetzteSpalte = "H"
+        If lProzent = True Or lDMSZ = True Then LetzteSpalte = "I"
+        If lProzent = True And lDMSZ = True Then LetzteSpalte = "J"
         If lEnd = True Then
-            lRund = 1
+            iChange = 1
         Else
-            lRund = 0
+            iChange = 0
             If lFirst = False Then
-                ' The order of these checks matters because each later match overwrites lRund. A
+                ' The order of these checks matters because each later match overwrites iChange. A
                 ' change in HA (1) outranks HS (2), which outranks GKL (3). Reordering them would
                 ' let a lower-level change hide a higher one.
-                If CStr(dsrs_row("GKL") & "") <> ValGkl Then lRund = 3
-                If CStr(dsrs_row("HS") & "") <> ValHs Then lRund = 2
-                If CStr(dsrs_row("HA")) <> ValHa Then lRund = 1
+                If CStr(dsrs_row("GKL") & "") <> ValGkl Then iChange = 3
+                If CStr(dsrs_row("HS") & "") <> ValHs Then iChange = 2
+                If CStr(dsrs_row("HA")) <> ValHa Then iChange = 1
             End If
         End If
-        If lEnd = True Then lRund = 1
-        ' lRund selects how many levels to close. 1 writes class, species and category rows, 2
+        If lEnd = True Then iChange = 1
+        ' iChange selects how many levels to close. 1 writes class, species and category rows, 2
         ' writes class and species rows, and 3 writes only the class row.
-        If lRund > 0 Then
-            Select Case lRund
+        If iChange > 0 Then
+            Select Case iChange
                 Case 1
                     ' The class row is skipped when its totals equal the species totals, since it
                     ' would only repeat the row below. For example, a category with a single class
@@ -45,10 +45,10 @@ Partial Public Class F_Start
                         objExcel.Range("G" + Trim(Str(Zeile))).Value = ZsSGkl
                         objExcel.Range("H" + Trim(Str(Zeile))).Value = ZsKGkl
 
-                        objExcel.Range("A" + Trim(Str(Zeile)), lSpSt + Trim(Str(Zeile))).Font.Bold = True
+                        objExcel.Range("A" + Trim(Str(Zeile)), LetzteSpalte + Trim(Str(Zeile))).Font.Bold = True
                         ' The rule starts at E for a class row, at C for a species row and at A
                         ' for a category row, so each rule spans only the columns of its level.
-                        lBereich = "E" + Trim(Str(Zeile)) + ":" + lSpSt + Trim(Str(Zeile))
+                        lBereich = "E" + Trim(Str(Zeile)) + ":" + LetzteSpalte + Trim(Str(Zeile))
                         If lDMSZ = True Then
                             If lProzent = True Then
                                 If ZsMGkl > 0 Then objExcel.Range("J" + Trim(Str(Zeile))).Value = ZsMGkl / ZsKGkl
@@ -69,8 +69,8 @@ Partial Public Class F_Start
                         objExcel.Range("G" + Trim(Str(Zeile))).Value = ZsSHs
                         objExcel.Range("H" + Trim(Str(Zeile))).Value = ZsKHs
 
-                        objExcel.Range("A" + Trim(Str(Zeile)), lSpSt + Trim(Str(Zeile))).Font.Bold = True
-                        lBereich = "C" + Trim(Str(Zeile)) + ":" + lSpSt + Trim(Str(Zeile))
+                        objExcel.Range("A" + Trim(Str(Zeile)), LetzteSpalte + Trim(Str(Zeile))).Font.Bold = True
+                        lBereich = "C" + Trim(Str(Zeile)) + ":" + LetzteSpalte + Trim(Str(Zeile))
                         If lDMSZ = True Then
                             If lProzent = True Then
                                 If ZsMHs > 0 Then objExcel.Range("J" + Trim(Str(Zeile))).Value = ZsMHs / ZsKHs
@@ -85,8 +85,8 @@ Partial Public Class F_Start
                     objExcel.Range("A" + Trim(Str(Zeile))).Value = ValHa
                     objExcel.Range("G" + Trim(Str(Zeile))).Value = ZsSHa
                     objExcel.Range("H" + Trim(Str(Zeile))).Value = ZsKHa
-                    objExcel.Range("A" + Trim(Str(Zeile)), lSpSt + Trim(Str(Zeile))).Font.Bold = True
-                    lBereich = "A" + Trim(Str(Zeile)) + ":" + lSpSt + Trim(Str(Zeile))
+                    objExcel.Range("A" + Trim(Str(Zeile)), LetzteSpalte + Trim(Str(Zeile))).Font.Bold = True
+                    lBereich = "A" + Trim(Str(Zeile)) + ":" + LetzteSpalte + Trim(Str(Zeile))
                     If lDMSZ = True Then
                         If lProzent = True Then
                             If ZsMHa > 0 Then objExcel.Range("J" + Trim(Str(Zeile))).Value = ZsMHa / ZsKHa
@@ -115,8 +115,8 @@ Partial Public Class F_Start
                         objExcel.Range("G" + Trim(Str(Zeile))).Value = ZsSGkl
                         objExcel.Range("H" + Trim(Str(Zeile))).Value = ZsKGkl
 
-                        objExcel.Range("A" + Trim(Str(Zeile)), lSpSt + Trim(Str(Zeile))).Font.Bold = True
-                        lBereich = "E" + Trim(Str(Zeile)) + ":" + lSpSt + Trim(Str(Zeile))
+                        objExcel.Range("A" + Trim(Str(Zeile)), LetzteSpalte + Trim(Str(Zeile))).Font.Bold = True
+                        lBereich = "E" + Trim(Str(Zeile)) + ":" + LetzteSpalte + Trim(Str(Zeile))
                         If lDMSZ = True Then
                             If lProzent = True Then
                                 If ZsMGkl > 0 Then objExcel.Range("J" + Trim(Str(Zeile))).Value = ZsMGkl / ZsKGkl
@@ -133,8 +133,8 @@ Partial Public Class F_Start
                     objExcel.Range("G" + Trim(Str(Zeile))).Value = ZsSHs
                     objExcel.Range("H" + Trim(Str(Zeile))).Value = ZsKHs
 
-                    objExcel.Range("A" + Trim(Str(Zeile)), lSpSt + Trim(Str(Zeile))).Font.Bold = True
-                    lBereich = "C" + Trim(Str(Zeile)) + ":" + lSpSt + Trim(Str(Zeile))
+                    objExcel.Range("A" + Trim(Str(Zeile)), LetzteSpalte + Trim(Str(Zeile))).Font.Bold = True
+                    lBereich = "C" + Trim(Str(Zeile)) + ":" + LetzteSpalte + Trim(Str(Zeile))
                     If lDMSZ = True Then
                         If lProzent = True Then
                             If ZsMHs > 0 Then objExcel.Range("J" + Trim(Str(Zeile))).Value = ZsMHs / ZsKHs
@@ -159,8 +159,8 @@ Partial Public Class F_Start
                     objExcel.Range("G" + Trim(Str(Zeile))).Value = ZsSGkl
                     objExcel.Range("H" + Trim(Str(Zeile))).Value = ZsKGkl
 
-                    objExcel.Range("A" + Trim(Str(Zeile)), lSpSt + Trim(Str(Zeile))).Font.Bold = True
-                    lBereich = "E" + Trim(Str(Zeile)) + ":" + lSpSt + Trim(Str(Zeile))
+                    objExcel.Range("A" + Trim(Str(Zeile)), LetzteSpalte + Trim(Str(Zeile))).Font.Bold = True
+                    lBereich = "E" + Trim(Str(Zeile)) + ":" + LetzteSpalte + Trim(Str(Zeile))
                     If lDMSZ = True Then
                         If lProzent = True Then
                             If ZsMGkl > 0 Then objExcel.Range("J" + Trim(Str(Zeile))).Value = ZsMGkl / ZsKGkl

@@ -8,27 +8,27 @@ Partial Public Class F_Start
     ''' writes, and resets the sums it has written.
     ''' </summary>
     Private Sub WriteZsSchicht(ByVal dsrs_row As DataRow, ByVal lFirst As Boolean, ByVal lEnd As Boolean)
-        Dim case_ As Integer
-        Dim Zeichen As String
+        Dim iChange As Integer
+        Dim LetzteSpalte As String
         Dim Zelle As String
 
         If lProzent Then
-            Zeichen = "I"
+            LetzteSpalte = "I"
         Else
-            Zeichen = "H"
+            LetzteSpalte = "H"
         End If
         If lEnd Then
-            case_ = 1
+            iChange = 1
         Else
-            case_ = 0
+            iChange = 0
             If Not lFirst Then
-                If CStr(dsrs_row.Item("HS")) <> ValHs Then case_ = 2
+                If CStr(dsrs_row.Item("HS")) <> ValHs Then iChange = 2
                 ' Checked after HS so that a main group change wins over a sub group change.
-                If CStr(dsrs_row.Item("HA")) <> ValHa Then case_ = 1
+                If CStr(dsrs_row.Item("HA")) <> ValHa Then iChange = 1
             End If
         End If
-        If case_ > 0 Then
-            Select Case case_
+        If iChange > 0 Then
+            Select Case iChange
                 Case 1  ' Anderer A-Baum - letzte Zeile Gesamtzeile
                     ' When the sub group sums equal the main sums, a sub row would only repeat the
                     ' total, so it is skipped.
@@ -39,16 +39,16 @@ Partial Public Class F_Start
                         objExcel.Range("C" & Trim(Str(Zeile))).Value = ValHs
                         objExcel.Range("F" & Trim(Str(Zeile))).Value = ZsRHs
                         objExcel.Range("H" & Trim(Str(Zeile))).Value = ZsKHs
-                        objExcel.Range("A" & Trim(Str(Zeile)), Zeichen & Trim(Str(Zeile))).Font.Bold = True
-                        Zelle = "C" & Trim(Str(Zeile)) & ":" & Zeichen & Trim(Str(Zeile))
+                        objExcel.Range("A" & Trim(Str(Zeile)), LetzteSpalte & Trim(Str(Zeile))).Font.Bold = True
+                        Zelle = "C" & Trim(Str(Zeile)) & ":" & LetzteSpalte & Trim(Str(Zeile))
                         WriteStrichOben(Zelle)
                         Zeile = Zeile + 1
                     End If
                     objExcel.Range("A" & Trim(Str(Zeile))).Value = ValHa
                     objExcel.Range("F" & Trim(Str(Zeile))).Value = ZsRHa
                     objExcel.Range("H" & Trim(Str(Zeile))).Value = ZsKHa
-                    objExcel.Range("A" & Trim(Str(Zeile)), Zeichen & Trim(Str(Zeile))).Font.Bold = True
-                    Zelle = "A" & Trim(Str(Zeile)) & ":" & Zeichen & Trim(Str(Zeile))
+                    objExcel.Range("A" & Trim(Str(Zeile)), LetzteSpalte & Trim(Str(Zeile))).Font.Bold = True
+                    Zelle = "A" & Trim(Str(Zeile)) & ":" & LetzteSpalte & Trim(Str(Zeile))
                     WriteStrichOben(Zelle)
                     ' All sums are reset, including the ZsS values, which are never written here.
                     ZsKHa = 0
@@ -62,8 +62,8 @@ Partial Public Class F_Start
                     objExcel.Range("C" & Trim(Str(Zeile))).Value = ValHs
                     objExcel.Range("F" & Trim(Str(Zeile))).Value = ZsRHs
                     objExcel.Range("H" & Trim(Str(Zeile))).Value = ZsKHs
-                    objExcel.Range("A" & Trim(Str(Zeile)), Zeichen & Trim(Str(Zeile))).Font.Bold = True
-                    Zelle = "C" & Trim(Str(Zeile)) & ":" & Zeichen & Trim(Str(Zeile))
+                    objExcel.Range("A" & Trim(Str(Zeile)), LetzteSpalte & Trim(Str(Zeile))).Font.Bold = True
+                    Zelle = "C" & Trim(Str(Zeile)) & ":" & LetzteSpalte & Trim(Str(Zeile))
                     WriteStrichOben(Zelle)
                     ZsKHs = 0
                     ZsRHs = 0

@@ -53,7 +53,7 @@ Partial Public Class F_Start
 	Public HK_Lagerort As Boolean
 	Public HK_Projekt As Boolean
 	Public HK_Objekt As Boolean
-	Public HK_AfufhrOrtName As Boolean
+	Public HK_AbfuhrOrtName As Boolean
 	Public HK_Reltable1 As Boolean
 	Public HK_Reltable2 As Boolean
 	Public HK_Reltable3 As Boolean
@@ -86,7 +86,7 @@ Partial Public Class F_Start
 	Public LK_Lagerort As Boolean
 	Public LK_Projekt As Boolean
 	Public LK_Objekt As Boolean
-	Public LK_AfufhrOrtName As Boolean
+	Public LK_AbfuhrOrtName As Boolean
 	Public LK_Reltable1 As Boolean
 	Public LK_Reltable2 As Boolean
 	Public LK_Reltable3 As Boolean
@@ -146,26 +146,26 @@ Partial Public Class F_Start
 	Public strParamSpeicherpfad As String
 
 
-	Public lblHeaderLine1 As String
-	Public lblHeaderLine2 As String
-	Public lblHeaderLine3 As String
-	Public lblHeaderLine4 As String
-	Public lblHeaderLine5 As String
-	Public lblHeaderLine6 As String
-	Public lblHeaderLine7 As String
-	Public lblHeaderLine8 As String
+	Public strHeaderLine1 As String
+	Public strHeaderLine2 As String
+	Public strHeaderLine3 As String
+	Public strHeaderLine4 As String
+	Public strHeaderLine5 As String
+	Public strHeaderLine6 As String
+	Public strHeaderLine7 As String
+	Public strHeaderLine8 As String
 
-	Public lblHeaderLine1Pos As String
-	Public lblHeaderLine2Pos As String
-	Public lblHeaderLine3Pos As String
-	Public lblHeaderLine4Pos As String
-	Public lblHeaderLine5Pos As String
-	Public lblHeaderLine6Pos As String
-	Public lblHeaderLine7Pos As String
-	Public lblHeaderLine8Pos As String
+	Public strHeaderLine1Pos As String
+	Public strHeaderLine2Pos As String
+	Public strHeaderLine3Pos As String
+	Public strHeaderLine4Pos As String
+	Public strHeaderLine5Pos As String
+	Public strHeaderLine6Pos As String
+	Public strHeaderLine7Pos As String
+	Public strHeaderLine8Pos As String
 
-	Public lblHeaderPicture1 As String
-	Public lblHeaderPicture1Pos As String
+	Public strHeaderPicture1 As String
+	Public strHeaderPicture1Pos As String
 
 	Public strVorlage As String
 
@@ -252,7 +252,7 @@ Partial Public Class F_Start
 		InitializeComponent()
 	End Sub
 
-	Private Sub frmMain_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+	Private Sub F_Start_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 		bIsStarting = True
 		Dim strFehler As String
 		Dim iCheck As Integer = param.CheckParameter()

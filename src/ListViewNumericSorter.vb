@@ -12,11 +12,11 @@ Public Class ListViewStringSort
     ''' </summary>
     ''' <param name="sortColumn"></param>
     ''' <param name="ssortOrder"></param>
-    Public Sub New(ByVal sortColumn As Integer, ByVal ssortOrder As SortOrder)
+    Public Sub New(ByVal sortColumn As Integer, ByVal sortOrder As SortOrder)
         ' Set the column to sort by
         mSortColumn = sortColumn
         ' Set the sort order
-        mSortOrder = ssortOrder
+        mSortOrder = sortOrder
     End Sub
     ''' <summary>
     ''' Compares x and y, returns -1 if x is less than y。。

@@ -71,12 +71,12 @@ Public Class SQL
     ''' </summary>
     Public Function Execute(ByVal SQL_Statement As String) As DataSet
         Dim myDataSet As New DataSet
-        Dim SelectCommand As New SqlDataAdapter
+        Dim adapter As New SqlDataAdapter
 
-        SelectCommand.SelectCommand = New SqlCommand(SQL_Statement, Instance)
+        adapter.SelectCommand = New SqlCommand(SQL_Statement, Instance)
 
         Try
-            SelectCommand.Fill(myDataSet)
+            adapter.Fill(myDataSet)
         Catch ex As Exception
             Call MsgBox(ex.Message)
         End Try
@@ -88,12 +88,11 @@ Public Class SQL
     ''' <summary>
     ''' Errors are shown in a message box and not passed to the caller.
     ''' </summary>
-    Public Sub ExecuteCommand(ByVal SelectCommand As SqlCommand)
-        ' dynamic configuration
-        SelectCommand.Connection = Instance
+    Public Sub ExecuteCommand(ByVal command As SqlCommand)
+        command.Connection = Instance
 
         Try
-            SelectCommand.ExecuteNonQuery()
+            command.ExecuteNonQuery()
         Catch ex As Exception
             Call MsgBox(ex.Message)
         End Try

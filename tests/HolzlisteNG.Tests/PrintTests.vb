@@ -17,7 +17,7 @@ Public Class PrintTests
     End Function
 
     Private Shared Sub SelectLots(form As F_Start, ParamArray lots As String())
-        Dim box = Ctl(Of ListBox)(form, "lblLos")
+        Dim box = Ctl(Of ListBox)(form, "lstLos")
         For Each lot In lots : box.SelectedItems.Add(lot) : Next
     End Sub
 

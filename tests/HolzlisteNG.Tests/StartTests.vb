@@ -7,7 +7,7 @@ Public Class StartTests
     End Function
 
     Private Shared Function Lots(form As Form) As String
-        Return String.Join(", ", Ctl(Of ListBox)(form, "lblLos").Items.Cast(Of Object))
+        Return String.Join(", ", Ctl(Of ListBox)(form, "lstLos").Items.Cast(Of Object))
     End Function
 
     Public Sub BadLineNamesTheFieldAndEndsTheForm()
@@ -25,7 +25,7 @@ Public Class StartTests
         Equal("401, 402", Lots(form))
         Equal("Ausdruck", Ctl(Of Button)(form, "btnAusdruck").Text)
         Check(form.Text.StartsWith("Holzliste Version "), "the title with the version, got " & form.Text)
-        Equal("Forstbetrieb Demo", form.lblHeaderLine1, "the template's ini.headerline1 from the settings file")
+        Equal("Forstbetrieb Demo", form.strHeaderLine1, "the template's ini.headerline1 from the settings file")
         Equal(0, Messages.Count, "messages")
         form.Close()
     End Sub
