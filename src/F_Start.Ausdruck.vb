@@ -36,7 +36,7 @@ Partial Public Class F_Start
                 parsed_key = Trim(UCase(Strings.Left(strLine, Mark - 1)))
                 strValue = Trim(Strings.Right(strLine, Len(strLine) - Mark))
                 If parsed_key = IniCode Then
-                    strResult = Trim(strValue)
+                    strResult = strValue
                     Found = True
                 End If
             End If
@@ -68,7 +68,7 @@ Partial Public Class F_Start
             ' If several option rows match, the last one wins; no rows returns an empty path
             ' without a message.
             For Each row1 As DataRow In ds0.Tables(0).Rows
-                Ergebnis = row1(0).ToString() & ""
+                Ergebnis = row1(0).ToString()
             Next
             If Ergebnis <> "" Then
                 ' Guarantees a trailing backslash so file names can be appended directly.
@@ -109,7 +109,6 @@ Partial Public Class F_Start
 
         Dim excel As Object = CreateObject("Excel.Application")
         Cursor.Current = Cursors.WaitCursor
-        Dim inhalt As String = ""
 
         excel.Visible = False
 
@@ -136,8 +135,7 @@ Partial Public Class F_Start
                 If j = 0 Then
                     Daten(i + 1, j) = listView1.Items(i).Text
                 Else
-                    inhalt = listView1.Items(i).SubItems(j).Text
-                    Daten(i + 1, j) = inhalt
+                    Daten(i + 1, j) = listView1.Items(i).SubItems(j).Text
                 End If
             Next
         Next
@@ -400,7 +398,6 @@ Partial Public Class F_Start
 
         Dim strPath As String = System.IO.Path.GetTempPath
         Dim strFile As String
-        Dim myEx As Exception
 
         ' Slashes are removed because they cannot appear in a file name, e.g. R/15 becomes
         ' LFS_R15.PDF in the temp folder.
@@ -416,8 +413,7 @@ Partial Public Class F_Start
                                       IgnorePrintAreas:=False,
                                       OpenAfterPublish:=False)
         Catch ex As Exception
-            myEx = ex
-            MsgBox(LoadString(204) & " " & LoadString(814) & " " & LoadString(9) & ": " & myEx.Message)
+            MsgBox(LoadString(204) & " " & LoadString(814) & " " & LoadString(9) & ": " & ex.Message)
             Exit Sub
 
         End Try
@@ -436,7 +432,6 @@ Partial Public Class F_Start
 
         Dim strPath As String = System.IO.Path.GetTempPath
         Dim strFile As String
-        Dim myEx As Exception
 
         strFile = "LFS_" & strBelegnummer.Replace("/", "") & ".xlsx"
 
@@ -453,8 +448,7 @@ Partial Public Class F_Start
             objExcel.Application.DisplayAlerts = True
 
         Catch ex As Exception
-            myEx = ex
-            MsgBox(LoadString(204) & " " & LoadString(814) & " " & LoadString(9) & ": " & myEx.Message)
+            MsgBox(LoadString(204) & " " & LoadString(814) & " " & LoadString(9) & ": " & ex.Message)
             objExcel.Application.DisplayAlerts = True
             Exit Sub
 
@@ -471,7 +465,6 @@ Partial Public Class F_Start
 
         Dim strPath As String = System.IO.Path.GetTempPath
         Dim strFile As String
-        Dim myEx As Exception
 
         strFile = "LFS_" & strBelegnummer.Replace("/", "") & ".xlsx"
 
@@ -487,8 +480,7 @@ Partial Public Class F_Start
             objExcel.Application.DisplayAlerts = True
 
         Catch ex As Exception
-            myEx = ex
-            MsgBox(LoadString(204) & " " & LoadString(814) & " " & LoadString(9) & ": " & myEx.Message)
+            MsgBox(LoadString(204) & " " & LoadString(814) & " " & LoadString(9) & ": " & ex.Message)
             objExcel.Application.DisplayAlerts = True
             Exit Sub
 

@@ -13,7 +13,7 @@ Partial Public Class F_Start
             ' Close(False) discards unsaved changes without prompting. If Excel was never started
             ' or has already gone, the exception is swallowed so that closing the form is never
             ' blocked.
-            CType(Workbook, Excel.Workbook).Close(False)
+            Workbook.Close(False)
             objExcel.Quit()
             objExcel = Nothing
         Catch ex As Exception

@@ -123,7 +123,6 @@ Partial Public Class F_Start
 
 
             listView1.Clear()
-            i = 0
             If Not ds Is Nothing AndAlso ds.Tables.Count > 0 Then
                 listView1.Columns.Add(LoadString(432)) 'Liste
                 listView1.Columns.Add(LoadString(434)) 'Datum
@@ -132,16 +131,12 @@ Partial Public Class F_Start
                 listView1.Columns.Add(LoadString(519)) 'Waldbesitzer
                 listView1.Columns.Add(LoadString(100)) 'EMail WB
 
-                i = 0
-
                 For Each relRow As DataRow In ds.Tables(0).Rows
                     Dim viItem As ListViewItem
                     viItem = New ListViewItem(relRow.Item(1).ToString)
                     viItem.Tag = relRow.Item(0).ToString
 
-                    Dim count As Integer = listView1.Columns.Count
-
-                    For i = 2 To count
+                    For i = 2 To listView1.Columns.Count
                         viItem.SubItems.Add(New ListViewItem.ListViewSubItem(viItem, relRow.Item(i).ToString))
                     Next
 

@@ -84,7 +84,7 @@ Partial Public Class F_Start
             Dim pfad As String
             If ds.Tables.Count > 0 Then
                 For Each r As DataRow In ds.Tables(0).Rows
-                    pfad = If(r(0).ToString, "")
+                    pfad = r(0).ToString
                 Next
                 ' If there is no option row, pfad stays Nothing. VB compares Nothing equal to "",
                 ' so the PDF then goes into the database.
@@ -102,7 +102,7 @@ Partial Public Class F_Start
                     strSql = "select CONCAT(tka.typ,'\LIEFER\Liefer_',rk.NUMMER,'.pdf') as FilenameZusammengesetzt, CONCAT('Liefer_',rk.NUMMER,'.pdf') as Filename From RECH_KOPF rk inner join T_KAT_ADRESS tka on tka.ID = rk.ID_T_KAT_ADRESS where rk.id = " + SqlText(id)
                     ds = sql.Execute(strSql)
                     For Each s As DataRow In ds.Tables(0).Rows
-                        pfad += If(s(0).ToString, "")
+                        pfad += s(0).ToString
                         ' The stored file name is replaced by Liefer_<NUMMER>.pdf so that the
                         ' database name matches the file written to disk.
                         strFileName = s(1).ToString
@@ -173,7 +173,7 @@ Partial Public Class F_Start
         If RadLosPolterStammnummer.Checked Then EinzSort = SortLosPolterStammnummer
         If RadPolterLosStammnummer.Checked Then EinzSort = SortPolterLosStammnummer
 
-        strSQLAdd = "HAB_KOPF.ID = " & SqlText(strID_HAB_KOPF) & ""
+        strSQLAdd = "HAB_KOPF.ID = " & SqlText(strID_HAB_KOPF)
         LosStr = ""
 
         ' In this branch the lot list stays in LosStr and is not added to strSQLAdd.
@@ -224,7 +224,7 @@ Partial Public Class F_Start
             If Len(LosStr) > 0 And Strings.Right(LosStr, 1) = "," Then
                 LosStr = Strings.Left(LosStr, Len(LosStr) - 1)
             End If
-            strSQLAdd = "HAB_KOPF.ID = " & SqlText(strID_HAB_KOPF) & ""
+            strSQLAdd = "HAB_KOPF.ID = " & SqlText(strID_HAB_KOPF)
 
             ' Only selected lots filter POLTER.NUMMER. Without a selection no lot filter is added,
             ' and only AnzLose keeps the count of all lots.
@@ -288,7 +288,7 @@ Partial Public Class F_Start
         Dim strTempDir, strFileAttachDisplayName As String
         Dim objApp As Outlook.Application
         Dim objMail As Outlook._MailItem
-        Dim strFileAttach, strDisplayName As String
+        Dim strFileAttach As String
         Try
             ' If Outlook cannot start or create a mail item, the method leaves before any PDF is
             ' exported.
@@ -313,18 +313,13 @@ Partial Public Class F_Start
         objMail.To = GetFieldFromADR("WALDB", "EMAIL")
 
         strFileAttach = strTempDir & strFileAttachDisplayName
-        strDisplayName = strFileAttachDisplayName
         Try
             If strFileAttachDisplayName <> "" Then
-                Dim MyAttachments As Outlook.Attachments
-                Dim MyAttachment As Outlook.Attachment
                 Dim lPos As Integer
 
                 ' The position is the body length, so the attachment is placed after the text.
-                lPos = Int(objMail.Body.Length)
-                ' Get the Attachments collection of the item.
-                MyAttachments = objMail.Attachments
-                MyAttachment = MyAttachments.Add(strFileAttach, , lPos, strDisplayName)
+                lPos = objMail.Body.Length
+                objMail.Attachments.Add(strFileAttach, , lPos, strFileAttachDisplayName)
             End If
             objMail.Display()
         Catch ex As Exception
@@ -368,7 +363,7 @@ Partial Public Class F_Start
         If ds.Tables.Count > 0 Then
             For Each r As DataRow In ds.Tables(0).Rows
                 ' If several types match, the last row wins. No match returns "".
-                s = If(r(0).ToString, "")
+                s = r(0).ToString
             Next
         End If
         GetListenart = s
@@ -402,7 +397,7 @@ Partial Public Class F_Start
         If ds.Tables.Count > 0 Then
             For Each r As DataRow In ds.Tables(0).Rows
                 ' Only the last row is returned, and "" is returned if there are no rows.
-                s = If(r(0).ToString, "")
+                s = r(0).ToString
             Next
         End If
         GetBelegnummer = s

@@ -168,7 +168,6 @@ Partial Public Class F_Start
                     objExcel.Range("A" & Trim(Str(intAddressLine))).VerticalAlignment = Excel.Constants.xlTop
                     objExcel.Range("A" & Trim(Str(intAddressLine))).HorizontalAlignment = Excel.Constants.xlLeft
                     objExcel.Range("A" & Trim(Str(intAddressLine))).Font.Bold = True
-                    intAddressLine = CInt(Zeile)
                 End If
             End If
 
@@ -210,7 +209,7 @@ Partial Public Class F_Start
         If Not ds Is Nothing Then
             If ds.Tables.Count > 0 Then
                 For Each dr As DataRow In ds.Tables(0).Rows
-                    LoadAdressKategorieName = If(dr(0).ToString, "")
+                    LoadAdressKategorieName = dr(0).ToString
                 Next
             End If
         End If

@@ -84,7 +84,7 @@ Partial Public Class F_Start
             For Each myDataRow In myDataSet.Tables(0).Rows
                 ' Empty values still add a comma and only the final comma is cut, so the values A,
                 ' empty, B give "A,,B".
-                FeldString = FeldString & IIf(String.IsNullOrEmpty(myDataRow(0).ToString), "", myDataRow(0).ToString) & ","
+                FeldString = FeldString & myDataRow(0).ToString & ","
             Next
             FeldString = Trim(FeldString)
             If FeldString <> "" Then
@@ -110,7 +110,7 @@ Partial Public Class F_Start
             End If
             bFirst = True
             For Each myDataRow In myDataSet.Tables(0).Rows
-                FeldString = IIf(String.IsNullOrEmpty(myDataRow(0).ToString), "", myDataRow(0).ToString)
+                FeldString = myDataRow(0).ToString
                 If FeldString <> "" Or bLeereKopfzeilen Then
                     ' In list mode the label goes only on the first written row. The next values
                     ' follow in column D below it.
@@ -150,7 +150,7 @@ Partial Public Class F_Start
             FeldString = ""
             myDataSet = sql.Execute(Sqlstr)
             For Each myDataRow In myDataSet.Tables(0).Rows
-                FeldString = FeldString & IIf(String.IsNullOrEmpty(myDataRow(0).ToString), "", myDataRow(0).ToString) & ","
+                FeldString = FeldString & myDataRow(0).ToString & ","
             Next
             FeldString = Trim(FeldString)
             If FeldString <> "" Then
@@ -167,7 +167,7 @@ Partial Public Class F_Start
             myDataSet = sql.Execute(Sqlstr)
             bFirst = True
             For Each myDataRow In myDataSet.Tables(0).Rows
-                FeldString = IIf(String.IsNullOrEmpty(myDataRow(0).ToString), "", myDataRow(0).ToString)
+                FeldString = myDataRow(0).ToString
                 If FeldString <> "" Or bLeereKopfzeilen Then
                     If bFirst = True Then
                         objExcel.Range("A" & Trim(Str(Zeile))).Value = LoadString(strID)

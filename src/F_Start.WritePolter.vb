@@ -153,8 +153,7 @@ Partial Public Class F_Start
         If strFirma = "MIBELIX" Then
             PKs = "http://geoportal.bayern.de/bayernatlas/?X=" & strNord & "&Y=" & strOst & "&zoom=10&lang=de&topic=ba&bgLayer=atkis&catalogNodes=122&crosshair=marker"
             objExcel.Range("A" & VB.Trim(Str(Zeile))).Select()
-            Dim xl_Link As Object = objExcel.ActiveSheet.Hyperlinks
-            xl_Link.Add(Anchor:=objExcel.Selection, Address:=PKs, TextToDisplay:="Link zu Bayeratlas ...")
+            objExcel.ActiveSheet.Hyperlinks.Add(Anchor:=objExcel.Selection, Address:=PKs, TextToDisplay:="Link zu Bayeratlas ...")
             Zeile = Zeile + 1  'bump to the next row
         End If
 
@@ -172,7 +171,6 @@ Partial Public Class F_Start
         Dim Grad As Short
         Dim Rest1 As Double
         Dim Min As Short
-        Dim Rest2 As Double
         Dim Sek As Double
 
         Try
@@ -189,8 +187,7 @@ Partial Public Class F_Start
                 Rest1 = Math.Abs(C1 - Grad) * 60
 
                 Min = Int(Rest1)
-                Rest2 = (Rest1 - Min) * 60
-                Sek = Rest2
+                Sek = (Rest1 - Min) * 60
                 GetGMS = Grad & "° " & Min & "' " & Math.Round(Sek, 2) & "''"
 
             Else

@@ -155,9 +155,8 @@ Partial Public Class F_Start
                     Zeile = Zeile + 1
                     objExcel.Range("A" & Trim(Str(Zeile))).Value = LoadString(575) & " (" & LoadString(910) & "/" & LoadString(1041) & "):"
                     objExcel.Range("A" & Trim(Str(Zeile))).Font.Bold = True
-                    ' Stacked measure per piece, e.g. 30 over 12 pieces gives 2.5. Multiplying by
-                    ' 1 does not change the value.
-                    objExcel.Range("D" & Trim(Str(Zeile))).Value = System.Math.Round(((dblGesRm / dblGesStk) * 1), 2)
+                    ' Stacked measure per piece, e.g. 30 over 12 pieces gives 2.5.
+                    objExcel.Range("D" & Trim(Str(Zeile))).Value = System.Math.Round(dblGesRm / dblGesStk, 2)
                     objExcel.Range("D" & Trim(Str(Zeile))).NumberFormat = "0.000"
                 End If
                 Zeile = Zeile + 1

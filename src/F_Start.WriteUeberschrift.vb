@@ -139,7 +139,6 @@ Partial Public Class F_Start
         ' FEinzeln's upper bound is above 0.
         If DSArt <> 8 And UBound(FEinzeln) > 0 Then
             Dim j As Short  'zählt spalten
-            j = 1
             ' Finds the first empty cell in columns 1 to 20 of the header row. If all twenty are
             ' filled, j ends at 21.
             For j = 1 To 20

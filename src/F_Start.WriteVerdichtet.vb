@@ -28,9 +28,6 @@ Partial Public Class F_Start
         objExcel.Range(strRange).Font.Bold = True
         Zeile = Zeile + 1
 
-        ' strWhere is used unchanged as the whole filter condition of the query.
-        Dim strHolzsorte As String = strWhere
-
         '...Holzsortenbezeichnung
         '...Einstellung, ob KURZ oder LANG
         If lHolzsorteLangBeiVerdichtung = True Then
@@ -71,9 +68,9 @@ Partial Public Class F_Start
         strSQL &= "LEFT JOIN T_ME on T_ME.ID = HAB.ID_T_ME  "
         '...JOINS anhängen
         strSQL &= strJoin
-        ' strHolzsorte must be a nonempty SQL condition; "WHERE " with nothing after it breaks the
-        ' query.
-        strSQL = strSQL & "WHERE " & strHolzsorte & " "
+        ' strWhere is the whole filter condition and must be a nonempty SQL condition; "WHERE "
+        ' with nothing after it breaks the query.
+        strSQL = strSQL & "WHERE " & strWhere & " "
         ' Grouping uses the display names chosen in strBez2 and strBez1. With the KURZ setting,
         ' two species or assortments that share a short name are added together. HAB.ID_T_ME keeps
         ' units with the same short name in separate rows. ORDER BY repeats the same keys, so rows
@@ -173,13 +170,11 @@ Partial Public Class F_Start
                         If lProzent = True Then
                             ' nimmt die Mengeneinheit und teilt sie durch den Gesamtwert
                             For lZeile = (BlockStartZeile + 1) To Zeile
-                                Dim zzz As String
                                 ' Divides each row's m³ by the block total in H of the total row.
                                 ' For example, 2.5 / 10 shows as 25.0%. The total row divides by
                                 ' itself and shows 100.0%. Because these are formulas, the shares
                                 ' follow any later change in H.
-                                zzz = "=" & "H" & Trim$(Str$(lZeile)) & "/ H" & Trim$(Str$(Zeile))
-                                objExcel.Range("I" & Trim$(Str$(lZeile))).Formula = zzz
+                                objExcel.Range("I" & Trim$(Str$(lZeile))).Formula = "=" & "H" & Trim$(Str$(lZeile)) & "/ H" & Trim$(Str$(Zeile))
                                 objExcel.Range("I" & Trim$(Str$(lZeile))).NumberFormat = "0.0%"
 
                             Next
@@ -243,9 +238,7 @@ Partial Public Class F_Start
                         If lProzent = True Then
                             ' nimmt die Mengeneinheit und teilt sie durch den Gesamtwert
                             For lZeile = (BlockStartZeile + 1) To Zeile
-                                Dim zzz As String
-                                zzz = "=" & "H" & Trim$(Str$(lZeile)) & "/ H" & Trim$(Str$(Zeile))
-                                objExcel.Range("I" & Trim$(Str$(lZeile))).Formula = zzz
+                                objExcel.Range("I" & Trim$(Str$(lZeile))).Formula = "=" & "H" & Trim$(Str$(lZeile)) & "/ H" & Trim$(Str$(Zeile))
                                 objExcel.Range("I" & Trim$(Str$(lZeile))).NumberFormat = "0.0%"
 
                             Next
@@ -499,9 +492,7 @@ Partial Public Class F_Start
                 If lProzent = True Then
                     ' nimmt die Mengeneinheit und teilt sie durch den Gesamtwert
                     For lZeile = (BlockStartZeile + 1) To Zeile
-                        Dim zzz As String
-                        zzz = "=" & "H" & Trim$(Str$(lZeile)) & "/ H" & Trim$(Str$(Zeile))
-                        objExcel.Range("I" & Trim$(Str$(lZeile))).Formula = zzz
+                        objExcel.Range("I" & Trim$(Str$(lZeile))).Formula = "=" & "H" & Trim$(Str$(lZeile)) & "/ H" & Trim$(Str$(Zeile))
                         objExcel.Range("I" & Trim$(Str$(lZeile))).NumberFormat = "0.0%"
 
                     Next
@@ -574,9 +565,7 @@ Partial Public Class F_Start
                 If lProzent = True Then
                     ' nimmt die Mengeneinheit und teilt sie durch den Gesamtwert
                     For lZeile = (BlockStartZeile + 1) To Zeile
-                        Dim zzz As String
-                        zzz = "=" & "H" & Trim$(Str$(lZeile)) & "/ H" & Trim$(Str$(Zeile))
-                        objExcel.Range("I" & Trim$(Str$(lZeile))).Formula = zzz
+                        objExcel.Range("I" & Trim$(Str$(lZeile))).Formula = "=" & "H" & Trim$(Str$(lZeile)) & "/ H" & Trim$(Str$(Zeile))
                         objExcel.Range("I" & Trim$(Str$(lZeile))).NumberFormat = "0.0%"
 
                     Next

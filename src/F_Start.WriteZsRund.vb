@@ -24,8 +24,8 @@ Partial Public Class F_Start
                 ' The order of these checks matters because each later match overwrites iChange. A
                 ' change in HA (1) outranks HS (2), which outranks GKL (3). Reordering them would
                 ' let a lower-level change hide a higher one.
-                If CStr(dsrs_row("GKL") & "") <> ValGkl Then iChange = 3
-                If CStr(dsrs_row("HS") & "") <> ValHs Then iChange = 2
+                If dsrs_row("GKL") & "" <> ValGkl Then iChange = 3
+                If dsrs_row("HS") & "" <> ValHs Then iChange = 2
                 If CStr(dsrs_row("HA")) <> ValHa Then iChange = 1
             End If
         End If

@@ -302,7 +302,7 @@ Partial Public Class F_Start
 		End Select
 		ReinstallStrings()
 		LoadFormStrings()
-		Me.Text = LoadString(1436) & String.Format(" Version {0}.{1}.{2}.{3}", My.Application.Info.Version.Major.ToString(), My.Application.Info.Version.Minor, My.Application.Info.Version.Build, My.Application.Info.Version.Revision)
+		Me.Text = LoadString(1436) & String.Format(" Version {0}.{1}.{2}.{3}", My.Application.Info.Version.Major, My.Application.Info.Version.Minor, My.Application.Info.Version.Build, My.Application.Info.Version.Revision)
 		' Cleared only after the form strings and title are loaded, and before the list view is
 		' filled and any automatic output starts.
 		bIsStarting = False
@@ -347,11 +347,7 @@ Partial Public Class F_Start
 		cbLosweise.Checked = CBool(lLosweise)
 		cbEmail.Checked = CBool(lMailSenden)
 		Dim iTage As Integer
-		If Trim(CStr(LetztenTage)) <> "" Then
-			iTage = CInt(Val(Trim(CStr(LetztenTage))))
-		Else
-			iTage = 0
-		End If
+		iTage = CInt(LetztenTage)
 		' The start date lies LetztenTage days before today, so 7 on the 10th of a month gives the
 		' 3rd, and 0 gives today. The date text is written and read back in the current culture's
 		' short format.
