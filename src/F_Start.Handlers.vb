@@ -4,9 +4,6 @@ Imports Microsoft.Office.Interop
 Partial Public Class F_Start
     Inherits System.Windows.Forms.Form
 
-    'Wird vom Windows Form-Designer benötigt.
-
-
     Private Sub F_Start_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
 
         Try

@@ -77,7 +77,7 @@ Partial Public Class F_Start
                 Me.Refresh()
 
                 If lFirstLoop = False Then '09.11.2011 Beim ersten loop ist der Kopf schon da
-                    'Die Variablen dienen zum zerlegen eines Kopfes, es liegt three Deklaration in basGlobalDecl.bas
+                    'Die Variablen dienen zum zerlegen eines Kopfes, es liegt die Deklaration in basGlobalDecl.bas
                     If KopfKopieStart = 0 Then
                         KopfKopieStart = 1
                     End If

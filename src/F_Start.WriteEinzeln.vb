@@ -490,8 +490,8 @@ Partial Public Class F_Start
                     'kubatur nach oben addieren
                     objExcel.Range("H" & Trim(Str(Zeile)) & ":H" & Trim(Str(Zeile))).Select()
                     objExcel.Selection.NumberFormat = strFormat
-                    ' The `& ""` turns the field into a string, which is then converted back to
-                    ' Double for the addition.
+                    ' The sum is taken first; the `& ""` turns it into a string, which is then
+                    ' converted back to Double for the assignment.
                     dKubaEp = dKubaEp + ds1.Tables(0).Rows(i).Item("KUBATUR") & ""
                     dStkEsum = dStkEsum + ds1.Tables(0).Rows(i).Item("STK") & ""
 

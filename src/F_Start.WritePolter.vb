@@ -114,7 +114,7 @@ Partial Public Class F_Start
         Zeile = Zeile + 1
         If lPolterKoordinatenNeueZeile Then
             objExcel.Range("A" & VB.Trim(Str(Zeile))).Value = strCoord1 & strCoord2
-            Zeile = Zeile + 1  'bump to the next row
+            Zeile = Zeile + 1
         End If
         PKs = ""
 
@@ -145,7 +145,7 @@ Partial Public Class F_Start
         If PKs <> "" Then
             objExcel.Range("A" & VB.Trim(Str(Zeile))).Value = PKs
             objExcel.Range("A" & VB.Trim(Str(Zeile))).Font.Bold = True
-            Zeile = Zeile + 1  'bump to the next row
+            Zeile = Zeile + 1
         End If
 
         ' For this one customer a hyperlink row follows the pile. Hyperlinks.Add anchors on the
@@ -154,7 +154,7 @@ Partial Public Class F_Start
             PKs = "http://geoportal.bayern.de/bayernatlas/?X=" & strNord & "&Y=" & strOst & "&zoom=10&lang=de&topic=ba&bgLayer=atkis&catalogNodes=122&crosshair=marker"
             objExcel.Range("A" & VB.Trim(Str(Zeile))).Select()
             objExcel.ActiveSheet.Hyperlinks.Add(Anchor:=objExcel.Selection, Address:=PKs, TextToDisplay:="Link zu Bayeratlas ...")
-            Zeile = Zeile + 1  'bump to the next row
+            Zeile = Zeile + 1
         End If
 
 

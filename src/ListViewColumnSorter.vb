@@ -28,7 +28,7 @@ Public Class ListViewColumnSorter
     End Sub
 
     ''' <summary>
-    ''' Compares x and y, returns -1 if x is less than y 。
+    ''' Compares x and y, returns -1 if x is less than y.
     ''' </summary>
     ''' <param name="x">Sort object1</param>
     ''' <param name="y">Sort object2</param>

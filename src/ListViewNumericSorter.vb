@@ -19,7 +19,7 @@ Public Class ListViewStringSort
         mSortOrder = sortOrder
     End Sub
     ''' <summary>
-    ''' Compares x and y, returns -1 if x is less than y。。
+    ''' Compares x and y, returns -1 if x is less than y.
     ''' </summary>
     ''' <param name="x">Sort object1</param>
     ''' <param name="y">Sort object2</param>
@@ -74,7 +74,7 @@ Public Class ListViewNumericSort
         mSortOrder = sortOrder
     End Sub
     ''' <summary>
-    ''' Compares x and y, returns -1 if x is less than y。。
+    ''' Compares x and y, returns -1 if x is less than y.
     ''' </summary>
     ''' <param name="x">Sort object1</param>
     ''' <param name="y">Sort object2</param>
@@ -130,7 +130,7 @@ Public Class ListViewDateSort
         mSortOrder = sortOrder
     End Sub
     ''' <summary>
-    ''' Compares x and y, returns -1 if x is less than y。。
+    ''' Compares x and y, returns -1 if x is less than y.
     ''' </summary>
     ''' <param name="x">Sort object1</param>
     ''' <param name="y">Sort object2</param>

@@ -1,6 +1,6 @@
 Imports System.IO.Compression
 
-''' <summary>Jobs 8 and 9: documents printed into the Lieferschein template and stored in the database.</summary>
+''' <summary>Documents printed into the Lieferschein template and stored in the database.</summary>
 Public Class DocumentTests
     Private Shared Function SheetText(form As F_Start) As String
         Dim sheet = Excel(form).ActiveSheet

@@ -1,4 +1,4 @@
-''' <summary>Job 7: a list printed and mailed as PDF through Outlook.</summary>
+''' <summary>A list printed and mailed as PDF through Outlook.</summary>
 Public Class MailTests
     Private Shared Sub SelectList(form As Form, name As String)
         Dim view = Ctl(Of ListView)(form, "listView1")

@@ -1,6 +1,6 @@
 Imports System.Reflection
 
-''' <summary>Job 6: Ausdruck prints the selected list into the Holzliste template, and the rules it rests on.</summary>
+''' <summary>Ausdruck prints the selected list into the Holzliste template, and the rules it rests on.</summary>
 Public Class PrintTests
     ''' <summary>Opens the form, picks the list type and list, lets setup pick lots, piles or flags, and clicks Ausdruck (no mail).</summary>
     Private Shared Function Print(list As String, Optional setup As Action(Of F_Start) = Nothing, Optional listType As String = "Verkauf") As F_Start

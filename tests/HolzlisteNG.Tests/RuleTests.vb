@@ -1,4 +1,4 @@
-''' <summary>Rules the jobs rest on that need no database: the start line, the connection string, the list view sorters.</summary>
+''' <summary>Rules the print and the start rest on that need no database: the start line, the connection string, the list view sorters.</summary>
 Public Class RuleTests
     Public Sub ParameterReadsTheSixFieldsAndTrimsThem()
         Dim p = NewParameter("| Data Source=x | C:\a.ini |5| 1 |RECHNUNG| 3 |")

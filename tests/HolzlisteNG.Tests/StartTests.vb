@@ -1,6 +1,6 @@
 Imports System.Reflection
 
-''' <summary>Jobs 1 to 5 and 10: the start, the filters, lots and piles, the sort, "?" and closing, through the form.</summary>
+''' <summary>The start, the filters, lots and piles, the sort, "?" and closing, through the form.</summary>
 Public Class StartTests
     Private Shared Function Names(form As Form) As String
         Return String.Join(", ", Ctl(Of ListView)(form, "listView1").Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
