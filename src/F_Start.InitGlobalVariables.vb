@@ -11,8 +11,6 @@ Partial Public Class F_Start
         Dim intZaehler As Integer
         Dim intMaxZeilen As Integer
         Dim blnOK As Boolean
-        Dim objExcelErr As Exception
-        Dim objExcelErr1 As Exception
 
         strVorlagenFilter = ""
         intMaxZeilen = 200
@@ -21,12 +19,12 @@ Partial Public Class F_Start
         Try
             objExcel = CType(GetObject("", "Excel.Application"), Excel.Application)
             blnOK = True
-        Catch objExcelErr
+        Catch objExcelErr As Exception
             Try
                 ' If no running instance can be obtained, a new one is started.
                 objExcel = CType(CreateObject("Excel.Application"), Excel.Application)
                 blnOK = True
-            Catch objExcelErr1
+            Catch objExcelErr1 As Exception
 
                 MsgBox("Excel konnte nicht gestartet werden.")
             End Try
