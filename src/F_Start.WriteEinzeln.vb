@@ -21,7 +21,7 @@ Partial Public Class F_Start
         Dim lMantel As Long
 
         Dim iStartSpalte As Short = 0
-        Dim i8 As Integer
+        Dim j As Integer
         Dim iHoehenSpalte, iHoehenNr As Integer
 
         'Einzelstammliste
@@ -411,28 +411,28 @@ Partial Public Class F_Start
                         strSql = strSql & "WHERE  HAB.HAB_MANTEL_ID = " & ds1.Tables(0).Rows(i).Item("ID_MANTEL") & " And HAB.ID = " & ds1.Tables(0).Rows(i).Item("ID_LOG")
                         ds2 = sql.Execute(strSql)
 
-                        For i8 = 0 To ds2.Tables(0).Rows.Count - 1
-                            objExcel.Range("A" & Trim(Str(Zeile))).Value = ds2.Tables(0).Rows(i8).Item("LOS") & ""
-                            objExcel.Range("B" & Trim(Str(Zeile))).Value = ds2.Tables(0).Rows(i8).Item("BLNR") & ""
-                            objExcel.Range("C" & Trim(Str(Zeile))).Value = ds2.Tables(0).Rows(i8).Item("HA") & ""
-                            objExcel.Range("D" & Trim(Str(Zeile))).Value = ds2.Tables(0).Rows(i8).Item("HS") & ""
-                            objExcel.Range("E" & Trim(Str(Zeile))).Value = ds2.Tables(0).Rows(i8).Item("GKL") & ""
-                            objExcel.Range("F" & Trim(Str(Zeile))).Value = ds2.Tables(0).Rows(i8).Item("STKL") & ""
+                        For j = 0 To ds2.Tables(0).Rows.Count - 1
+                            objExcel.Range("A" & Trim(Str(Zeile))).Value = ds2.Tables(0).Rows(j).Item("LOS") & ""
+                            objExcel.Range("B" & Trim(Str(Zeile))).Value = ds2.Tables(0).Rows(j).Item("BLNR") & ""
+                            objExcel.Range("C" & Trim(Str(Zeile))).Value = ds2.Tables(0).Rows(j).Item("HA") & ""
+                            objExcel.Range("D" & Trim(Str(Zeile))).Value = ds2.Tables(0).Rows(j).Item("HS") & ""
+                            objExcel.Range("E" & Trim(Str(Zeile))).Value = ds2.Tables(0).Rows(j).Item("GKL") & ""
+                            objExcel.Range("F" & Trim(Str(Zeile))).Value = ds2.Tables(0).Rows(j).Item("STKL") & ""
                             objExcel.Range("F" & Trim(Str(Zeile))).NumberFormat = "@"
-                            objExcel.Range("G" & Trim(Str(Zeile))).Value = ds2.Tables(0).Rows(i8).Item("LAENGE")
+                            objExcel.Range("G" & Trim(Str(Zeile))).Value = ds2.Tables(0).Rows(j).Item("LAENGE")
                             objExcel.Range("G" & Trim(Str(Zeile))).NumberFormat = "0.0"
-                            objExcel.Range("H" & Trim(Str(Zeile))).Value = ds2.Tables(0).Rows(i8).Item("DURCH")
-                            objExcel.Range("I" & Trim(Str(Zeile))).Value = ds2.Tables(0).Rows(i8).Item("STUCK")
-                            objExcel.Range("J" & Trim(Str(Zeile))).Value = ds2.Tables(0).Rows(i8).Item("KUBATUR")
-                            objExcel.Range("K" & Trim(Str(Zeile))).Value = ds2.Tables(0).Rows(i8).Item("ENTRINDUNG") & ""
+                            objExcel.Range("H" & Trim(Str(Zeile))).Value = ds2.Tables(0).Rows(j).Item("DURCH")
+                            objExcel.Range("I" & Trim(Str(Zeile))).Value = ds2.Tables(0).Rows(j).Item("STUCK")
+                            objExcel.Range("J" & Trim(Str(Zeile))).Value = ds2.Tables(0).Rows(j).Item("KUBATUR")
+                            objExcel.Range("K" & Trim(Str(Zeile))).Value = ds2.Tables(0).Rows(j).Item("ENTRINDUNG") & ""
                             objExcel.Range("L" & Trim(Str(Zeile))).Value = _
-                                IIf(ds2.Tables(0).Rows(i8).Item("RINDE_WERT") & "" = "", "", _
-                                ds2.Tables(0).Rows(i8).Item("RINDE_WERT") & " " & ds2.Tables(0).Rows(i8).Item("RINDEPROZENT") & "")
+                                IIf(ds2.Tables(0).Rows(j).Item("RINDE_WERT") & "" = "", "", _
+                                ds2.Tables(0).Rows(j).Item("RINDE_WERT") & " " & ds2.Tables(0).Rows(j).Item("RINDEPROZENT") & "")
                             ' dKuba and dStk start at 0 as Double defaults. They are reset after
                             ' each shell's totals row so one shell's details don't add into the
                             ' next.
-                            dKuba += ds2.Tables(0).Rows(i8).Item("KUBATUR")
-                            dStk += ds2.Tables(0).Rows(i8).Item("STUCK")
+                            dKuba += ds2.Tables(0).Rows(j).Item("KUBATUR")
+                            dStk += ds2.Tables(0).Rows(j).Item("STUCK")
                             Zeile = Zeile + 1
                         Next
 
@@ -511,12 +511,12 @@ Partial Public Class F_Start
 
             End Select
 
-            For i8 = 0 To UBound(FEinzeln)
-                If FEinzeln(i8).Feldname <> "" Then
+            For j = 0 To UBound(FEinzeln)
+                If FEinzeln(j).Feldname <> "" Then
                     ' Extra columns are read back by the same string used as the alias in the
                     ' SELECT. Their columns start at iStartSpalte, the offset returned by the current
                     ' header.
-                    objExcel.ActiveSheet.cells(Zeile, iStartSpalte + i8) = ds1.Tables(0).Rows(i).Item(FEinzeln(i8).Feldname)
+                    objExcel.ActiveSheet.cells(Zeile, iStartSpalte + j) = ds1.Tables(0).Rows(i).Item(FEinzeln(j).Feldname)
                 End If
             Next
 
