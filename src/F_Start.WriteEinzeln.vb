@@ -578,8 +578,8 @@ Partial Public Class F_Start
                                 objExcel.Cells(Zeile + 1, 8) = "" & ds3.Tables(0).Rows(0).Item("HOEHE_B_V") & "m"
                             End If
                             Zeile = Zeile + 2
-                            ' iHoehenSpalte is the column slot from 1 to 9, and iHoehenNr is the 1-based height
-                            ' number that also indexes ds4.
+                            ' iHoehenSpalte is the column slot from 1 to 9, and iHoehenNr is the
+                            ' 1-based height number that also indexes ds4.
                             iHoehenSpalte = 1
                             iHoehenNr = 1
 

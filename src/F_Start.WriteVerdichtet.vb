@@ -265,8 +265,9 @@ Partial Public Class F_Start
                 intLast = ds.Tables(0).Rows(k).Item("DSART")
                 '...Überschriften Verdichtung schreiben
                 Call WriteUebVerd(ds.Tables(0).Rows(k).Item("DSART"))
-                ' BlockStartZeile is one row above the current Zeile. Percentage formulas start at BlockStartZeile + 1
-                ' and the format ranges start at BlockStartZeile; both run to the block's total row.
+                ' BlockStartZeile is one row above the current Zeile. Percentage formulas start at
+                ' BlockStartZeile + 1 and the format ranges start at BlockStartZeile; both run to
+                ' the block's total row.
                 BlockStartZeile = Zeile - 1
                 ZsKHa = 0
                 ZsKHs = 0
